@@ -75,7 +75,7 @@ Public Class clsCondenser
     Private mcolValidScCircuits As Collection
     Private mcolALLErrors As Collection
     ''' <summary>
-    ''' Message text indexed by rating return code; only entries 0 to 6 are set.
+    ''' Message text indexed by rating return code; only entries 0 to 8 are set.
     ''' </summary>
     Private mstrErrors(100) As String
 
@@ -1616,9 +1616,9 @@ ErrTrap:
         'check target capacity
         ErrNo = 18102
         ' Target capacity is checked only for the Size choice, and must be above 0 and at most
-        ' 499999.
+        ' 499999; 0 is taken when a TargetLDB above EDB is given instead.
         If (mstrChoice = "S") Then
-            If ((mdblTargetCapacity <= 0) Or (mdblTargetCapacity > 499999)) Then
+            If ((mdblTargetCapacity < 0) Or (mdblTargetCapacity = 0 And mdblTargetLDB <= mdblEDB) Or (mdblTargetCapacity > 499999)) Then
                 'out of range
                 AddError(ErrNo, "Invalid Requested Capacity.")
             End If
@@ -1959,6 +1959,11 @@ ErrTrap:
                                                                COND_FLOW & " " & Pass & " " & row & " " & Ncirc,
                                                                Bessel.RFormat(LDB, 8, 2) & Bessel.RFormat(Qcoil, 8, 0)))
                     ValidNcirc = BestNcirc
+                    ' When no circuit count rated at all, -1 moves on to the next row count.
+                    If ValidNcirc = 0 Then
+                        ValidNcirc = -1
+                        ValidCoil = True
+                    End If
 
                     ' A coil short of RatedQ is kept in slot 2 as the fallback, but only if its
                     ' capacity beats what slot 2 already holds.
@@ -2117,6 +2122,8 @@ ErrTrap:
         mstrErrors(4) = "Illegal COILTYPE (Counter or Cross Flow only.)"
         mstrErrors(5) = "Illegal Rows for Counter or Cross flow coil."
         mstrErrors(6) = "Illegal Circuiting Specified."
+        mstrErrors(7) = "Cannot find Fin Surface."
+        mstrErrors(8) = "Unknown Execute Error."
     End Sub
 
     ''' <summary>
