@@ -1919,6 +1919,7 @@ ErrTrap:
                             mlngCircuits = Ncirc       ' # circuits
                             mdblLDB = LDB              'Lower Dry Bulb Temp 
                             mdblQcoil = Qcoil          'Compressor Q or Wkw
+                            mdblQcds = Qcds
                             mdblAPD = APDR             'Air Pressure Drop
                             mdblDelPrcds = DelPrcd     'Condensing Pressure Drop
                             mdblTrq20 = TR20           'Refrig line Temp. Rise
@@ -1937,6 +1938,7 @@ ErrTrap:
                             mdblDelPrCoil = DelPrCoil  'Condensing Coil Press Drop
                             mstrHGConnSize = ColConnHG.Item("0")
                             mstrLLConnSize = ColConnLL.Item("0")
+                            mstrDLConnSize = ColConnDL.Item("0")
                             If Qcoil > qmax Then
 
                                 qmax = Qcoil              'look for highest capacity coil...
