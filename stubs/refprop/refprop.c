@@ -160,7 +160,7 @@ static int satpress(double t, double *p, double *vl, double *vv, int *ierr, char
 {
     int it;
     double f = 1;
-    if (t >= fl.tc || t <= 0) { seterr(ierr, herr, 121, "Temperature at or above the critical one:", NULL); return 0; }
+    if (t >= fl.tc || t <= 0) { seterr(ierr, herr, 121, "Temperature at or above the critical one", NULL); return 0; }
     *p = fl.pc * exp(5.373 * (1 + fl.acf) * (1 - fl.tc / t));
     for (it = 0; it < 200 && fabs(f) > 1e-11; it++) {
         double zl, zv;
