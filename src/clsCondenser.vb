@@ -1871,8 +1871,8 @@ ErrTrap:
             ' The first pass through this loop rates every valid circuit count at 14 FPI and keeps
             ' the highest-capacity one as BestNcirc. Later passes keep that circuit count and step
             ' FPI down while the coil still meets RatedQ, so slot 1 ends up holding the lowest FPI
-            ' that still meets the target. The loop stops when a rating falls short (ValidCoil),
-            ' when FPI reaches 6, or when no circuit option exists.
+            ' that still meets the target. The loop stops when a rating falls short or fails
+            ' (ValidCoil), when FPI reaches 6, or when no circuit option exists.
             Do While ValidNcirc = 0 Or Not ValidCoil
 
                 BestNcirc = 0
@@ -1888,8 +1888,8 @@ ErrTrap:
                         'Get new output values..row, fpi and ncirc
                         If ValidNcirc <> 0 Then
                             ' After the first sweep only BestNcirc is rated, once per pass of this
-                            ' Do. FPI drops by one only when the previous rating succeeded, so a
-                            ' failed rating is retried at the same FPI.
+                            ' Do. FPI drops by one only when the previous rating succeeded; after a
+                            ' sweep whose last rating was not BestNcirc it is rated at the same FPI.
                             Ncirc = ValidNcirc
                             'no need to reject fpi 14
                             If Circuits = 0 Then row = row - 1
@@ -1950,10 +1950,12 @@ ErrTrap:
                                                       COND_FLOW & " " & Pass & " " & row & " " & Ncirc,
                                                       Bessel.RFormat(LDB, 8, 2) & Bessel.RFormat(Qcoil, 8, 0)))  'check ncirc
                         ' Once a circuit count is fixed, only one rating is made per pass, and its
-                        ' capacity is taken as qmax whether or not that rating succeeded.
+                        ' capacity is taken as qmax whether or not that rating succeeded. A failed
+                        ' rating ends the search at this row count.
                         If ValidNcirc <> 0 Then
                             qmax = Qcoil
                             BestNcirc = Ncirc
+                            If Circuits <> 0 Then ValidCoil = True
                             Exit For
                         End If
                     Next
@@ -1965,6 +1967,12 @@ ErrTrap:
                     If ValidNcirc = 0 Then
                         ValidNcirc = -1
                         ValidCoil = True
+                    End If
+                    ' The fields and connection lists hold the last coil rated. When that is not
+                    ' BestNcirc, BestNcirc is rated again at this FPI before anything is saved.
+                    If ValidNcirc > 0 And Ncirc <> ValidNcirc Then
+                        Circuits = -1
+                        Continue Do
                     End If
 
                     ' A coil short of RatedQ is kept in slot 2 as the fallback, but only if its
