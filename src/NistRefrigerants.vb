@@ -14,7 +14,7 @@ Module NistRefrigerants
     Public Const MAX_COMPS As Short = 20
     ''' <summary>
     ''' This holds the composition array that is passed by its first element to every library call.
-    ''' It is filled by SETMIXdll for a mixture; this code does not set it for a pure fluid.
+    ''' It is filled by SETMIXdll for a mixture, and set to 1 for a pure fluid.
     ''' </summary>
     Public grefdX(MAX_COMPS) As Double
     ''' <summary>
@@ -71,6 +71,9 @@ Module NistRefrigerants
                 Exit Sub
             End If
         End If
+        ' The key is dropped until this setup succeeds, so a failed setup is not taken for the
+        ' fluid loaded before it.
+        msCurrentFluid = ""
         sPath.Value = "ASH"
         lreprop = True
         'See if we can find NIST files in path setup in condenser.ini file
@@ -107,6 +110,7 @@ Module NistRefrigerants
             End If
         Else 'Single Component Fluid
             mlnc = 1 'One pure fluid
+            grefdX(0) = 1.0#
             sName.Value = gsNistLoc & "\fluids\" & sFluidName
             If Dir(Trim(sName.Value), FileAttribute.Normal) = "" Then
                 msErr.Value = sProcName & " Can't find support file:" & Trim(sName.Value)
@@ -139,8 +143,8 @@ Module NistRefrigerants
                 GoTo SetupFluid_Err
             End If
         End If
-        ' The name is stored only after every step succeeded. A failed setup leaves the previous
-        ' key in place, so the next call tries again.
+        ' The name is stored only after every step succeeded. A failed setup leaves no key, so
+        ' the next call tries again.
         msCurrentFluid = Trim(UCase(sFluidName))
         Exit Sub
 SetupFluid_Err:
@@ -337,7 +341,7 @@ Viscosity_Err:
         End If
         'Conversions:
         'Ignoring molecular weights of air
-        dConversion = (1000 * grefdWorkingFluidMW * 0.0022046) / 35.3417
+        dConversion = (1000 * grefdWorkingFluidMW * 0.0022046) / 35.3147
         'Returns:  Lbm/ft3
         NISTLiquidDensity = dD * dConversion
         Exit Function
@@ -367,7 +371,7 @@ Density_Err:
         End If
         'Conversions:
         'Ignoring molecular weights of air
-        dConversion = (1000 * grefdWorkingFluidMW * 0.0022046) / 35.3417
+        dConversion = (1000 * grefdWorkingFluidMW * 0.0022046) / 35.3147
         'Returns:  Lbm/ft3
         NISTVaporDensity = dDv * dConversion
         Exit Function
@@ -796,7 +800,7 @@ SpecificHeat_Err:
         End If
         'Conversions:
         'Ignoring molecular weights of air
-        dConversion = (1000 * grefdWorkingFluidMW * 0.0022046) / 35.3417
+        dConversion = (1000 * grefdWorkingFluidMW * 0.0022046) / 35.3147
         'Returns:  Lbm/ft3
         NISTSuperheatedDensity = dDv * dConversion
         Exit Function

@@ -245,7 +245,8 @@ void CRITPdll(double *x, double *tc, double *pc, double *dc, int *ierr, char *he
     *ierr = 0;
 }
 
-void WMOLdll(double *x, double *wm) { *wm = fl.wm; }
+/* The molar mass of the composition x: the stand-in's one component, by its mole fraction. */
+void WMOLdll(double *x, double *wm) { *wm = x[0] * fl.wm; }
 
 void SATTdll(double *t, double *x, int *kph, double *p, double *dl, double *dv, double *xl, double *xv,
              int *ierr, char *herr, int *ln)
