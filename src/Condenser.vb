@@ -413,7 +413,7 @@ Module Condenser
                 ' Within 0.002 of 1 the general NTU form divides by nearly zero, so it is
                 ' replaced.
                 If CRSup > 0.998 And CRSup < 1.002 Then
-                    NTUSup = -Math.Log(1 - EffSup)
+                    NTUSup = EffSup / (1 - EffSup)
                 End If 'LOPITAL's rule for 0 denominator
                 RowsSup = NTUSup * 4.5 * VDOT5 * 0.243 / UOASup
                 ' Tubes per row per circuit, times the rows used, times the length each tube adds.
@@ -620,6 +620,12 @@ Module Condenser
                 End If
                 iOpt = iOpt - 1
             Loop
+            ' When no circuit count exceeded MinScCirc, none was rated: there is no subcooler and no
+            ' subcooler drop.
+            If DelPrsc = 9999 Then
+                DelPrsc = 0
+                Ncsc = 0
+            End If
         End If
 
         APD = FinCalcs.CalcAPD(TubeOD, finSur, fpi, Rows, VDELA)
@@ -654,8 +660,8 @@ Module Condenser
         dblcolConnDLDelT.Add(0.0, strKey)
         If ConnTube <> "" Then
             If bScSpecTubes Then
-                RhoConn = NistRefrigerants.NISTSuperheatedDensity(Trq10, Prq10)
-                MuConn = NistRefrigerants.NISTSuperheatedViscosity(Trq10, Prq10)
+                RhoConn = NistRefrigerants.NISTLiquidDensity(Trq10)
+                MuConn = NistRefrigerants.NISTLiquidViscosity(Trq10)
             Else
                 RhoConn = NistRefrigerants.NISTLiquidDensity(Trq10)
                 MuConn = NistRefrigerants.NISTLiquidViscosity(Trq10)

@@ -300,7 +300,7 @@ Module Reclaim
                 DesuperReheat = cSMALLRECO
             End If
             If Qdso > Qmaxdso Then
-                If Rows = 1 And fpi = 6 Then
+                If Rows = rowsmin And fpi = 6 Then
                     DesuperReheat = cRECOSMALLQ
                 End If
             End If

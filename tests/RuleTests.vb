@@ -37,6 +37,11 @@ Public Class RuleTests
         Assert.True(condenser.PRISAREN_Trq10 < condenser.PRISAREN_Trq20)
         Assert.Equal(condenser.PRISAREN_DelPrcds + condenser.PRISAREN_DelPrsc, condenser.PRISAREN_DelPrCoil, 9)
         Assert.NotEqual("None", condenser.PRISAREN_OutConnDL(1))
+        ' No subcooler circuiting suits this flow: no subcooler drop, and a liquid line still sized.
+        Dim unsuited = Coil("FinHeight=60", "FinLength=120", "CFM=30000", "Rows=3", "FPI=14", "ScTubes=1", "Circuits=17")
+        Assert.Equal(0, unsuited.PRISAREN_Execute())
+        Assert.Equal(unsuited.PRISAREN_Prq20, unsuited.PRISAREN_Prq10)
+        Assert.Equal("7/8", unsuited.PRISAREN_OutConnLL(1))
     End Sub
 
     <Fact>
@@ -83,9 +88,11 @@ Public Class RuleTests
         Assert.Equal(0, condenser.PRISAREN_OutRows(1))
     End Sub
 
-    <Fact>
-    Public Sub DesuperheaterTooLargeForTheFlowIsReported()
-        Dim condenser = Coil("Choice=D", "CondFlow=2", "Wr=800")
+    <Theory>
+    <InlineData("Wr=800")>
+    <InlineData("Wr=3500,FinHeight=6,FinLength=96,CFM=2000,VaporTemp=180")> ' one row has no valid circuiting
+    Public Sub DesuperheaterTooLargeForTheFlowIsReported(ByVal settings As String)
+        Dim condenser = Coil({"Choice=D", "CondFlow=2"}.Concat(settings.Split(","c)).ToArray())
         Assert.Equal(10008, condenser.PRISAREN_Execute())
         Assert.Equal({"18210 - Minimum Coil Produces Condensing - Consider Reheat Coil", "10008 - Unknown Execute Error."}, Errors(condenser))
         Assert.Equal(0, condenser.PRISAREN_OutCount)
