@@ -895,7 +895,7 @@ Public Class clsCondenser
     ''' </summary>
     ReadOnly Property PRISAREN_OutConnHGList(ByVal iCoil As Integer, ByVal Index As Integer) As String
         Get
-            If iCoil >= 0 And iCoil <= PRISAREN_OutCount Then
+            If iCoil >= 1 And iCoil <= PRISAREN_OutCount Then
                 PRISAREN_OutConnHGList = mcolOutConnHGList(iCoil).Item(CStr(Index))
             Else
                 PRISAREN_OutConnHGList = ""
@@ -905,7 +905,7 @@ Public Class clsCondenser
 
     ReadOnly Property PRISAREN_OutConnHGFPM(ByVal iCoil As Integer, ByVal Index As Integer) As Double
         Get
-            If iCoil >= 0 And iCoil <= PRISAREN_OutCount Then
+            If iCoil >= 1 And iCoil <= PRISAREN_OutCount Then
                 PRISAREN_OutConnHGFPM = mcolOutConnHGFPM(iCoil).Item(CStr(Index))
             Else
                 PRISAREN_OutConnHGFPM = 0
@@ -915,7 +915,7 @@ Public Class clsCondenser
 
     ReadOnly Property PRISAREN_OutConnHGDelT(ByVal iCoil As Integer, ByVal Index As Integer) As Double
         Get
-            If iCoil >= 0 And iCoil <= PRISAREN_OutCount Then
+            If iCoil >= 1 And iCoil <= PRISAREN_OutCount Then
                 PRISAREN_OutConnHGDelT = mcolOutConnHGDelT(iCoil).Item(CStr(Index))
             Else
                 PRISAREN_OutConnHGDelT = 0
@@ -931,7 +931,7 @@ Public Class clsCondenser
 
     ReadOnly Property PRISAREN_OutConnDLList(ByVal iCoil As Integer, ByVal Index As Integer) As String
         Get
-            If iCoil >= 0 And iCoil <= PRISAREN_OutCount Then
+            If iCoil >= 1 And iCoil <= PRISAREN_OutCount Then
                 PRISAREN_OutConnDLList = mcolOutConnDLList(iCoil).Item(CStr(Index))
             Else
                 PRISAREN_OutConnDLList = ""
@@ -941,7 +941,7 @@ Public Class clsCondenser
 
     ReadOnly Property PRISAREN_OutConnDLFPM(ByVal iCoil As Integer, ByVal Index As Integer) As Double
         Get
-            If iCoil >= 0 And iCoil <= PRISAREN_OutCount Then
+            If iCoil >= 1 And iCoil <= PRISAREN_OutCount Then
                 PRISAREN_OutConnDLFPM = mcolOutConnDLFPM(iCoil).Item(CStr(Index))
             Else
                 PRISAREN_OutConnDLFPM = 0
@@ -951,7 +951,7 @@ Public Class clsCondenser
 
     ReadOnly Property PRISAREN_OutConnDLDelT(ByVal iCoil As Integer, ByVal Index As Integer) As Double
         Get
-            If iCoil >= 0 And iCoil <= PRISAREN_OutCount Then
+            If iCoil >= 1 And iCoil <= PRISAREN_OutCount Then
                 PRISAREN_OutConnDLDelT = mcolOutConnDLDelT(iCoil).Item(CStr(Index))
             Else
                 PRISAREN_OutConnDLDelT = 0
@@ -967,7 +967,7 @@ Public Class clsCondenser
 
     ReadOnly Property PRISAREN_OutConnLLList(ByVal iCoil As Integer, ByVal Index As Integer) As String
         Get
-            If iCoil >= 0 And iCoil <= PRISAREN_OutCount Then
+            If iCoil >= 1 And iCoil <= PRISAREN_OutCount Then
                 PRISAREN_OutConnLLList = mcolOutConnLLList(iCoil).Item(CStr(Index))
             Else
                 PRISAREN_OutConnLLList = ""
@@ -977,7 +977,7 @@ Public Class clsCondenser
 
     ReadOnly Property PRISAREN_OutConnLLFPM(ByVal iCoil As Integer, ByVal Index As Integer) As Double
         Get
-            If iCoil >= 0 And iCoil <= PRISAREN_OutCount Then
+            If iCoil >= 1 And iCoil <= PRISAREN_OutCount Then
                 PRISAREN_OutConnLLFPM = mcolOutConnLLFPM(iCoil).Item(CStr(Index))
             Else
                 PRISAREN_OutConnLLFPM = 0
@@ -987,7 +987,7 @@ Public Class clsCondenser
 
     ReadOnly Property PRISAREN_OutConnLLDelT(ByVal iCoil As Integer, ByVal Index As Integer) As Double
         Get
-            If iCoil >= 0 And iCoil <= PRISAREN_OutCount Then
+            If iCoil >= 1 And iCoil <= PRISAREN_OutCount Then
                 PRISAREN_OutConnLLDelT = mcolOutConnLLDelT(iCoil).Item(CStr(Index))
             Else
                 PRISAREN_OutConnLLDelT = 0
@@ -1228,6 +1228,13 @@ Public Class clsCondenser
 
             ' Only "R", "S", "D" and "H" compute anything. Any other choice, including "O" and the
             ' "C" set at construction, leaves retVal 0, so Execute returns 0 with no saved output.
+            ' "D" and "H" set none of these, so nothing from an earlier run is saved with them.
+            mdblQcds = 0
+            mdblPrq10 = 0
+            mdblPrq20 = 0
+            mdblDelPrCoil = 0
+            mstrLLConnSize = ""
+            mstrDLConnSize = ""
             Select Case mstrChoice
                 Case "R" 'Rate the specified coil..
                     retVal = Condenser.RateCondenser(mlngCondFlow, mlngTubeOD, mstrFIN_TYPE, _
@@ -1601,7 +1608,7 @@ ErrTrap:
         ErrNo = ErrNo + 10
 
         'Verify ALTD
-        If ((mdblALTD >= -500) And (mdblALTD >= 9999)) Then
+        If ((mdblALTD < -500) Or (mdblALTD >= 9999)) Then
             AddError(ErrNo, "Invalid Altitude.")
         End If
 
@@ -1721,7 +1728,7 @@ ErrTrap:
         mcolOutConnHG = New Collection
         mcolOutConnLL = New Collection
         mcolOutConnDL = New Collection
-        For i = 1 To 10
+        For i = 0 To 10
             mcolOutConnHGList(i) = New Collection
             mcolOutConnLLList(i) = New Collection
             mcolOutConnDLList(i) = New Collection

@@ -90,8 +90,15 @@ Public Class JobTests
 
     <Fact>
     Public Sub Job08_RateADesuperheater()
-        Dim condenser = Coil(Desuperheater.Split(","c))
+        ' A Rate run first, on the same object: none of its results may stay with the desuperheater.
+        Dim condenser = Coil()
+        condenser.PRISAREN_Execute()
+        For Each setting As String In Desuperheater.Split(","c)
+            CallByName(condenser, "PRISAREN_" & Split(setting, "=")(0), CallType.Let, Split(setting, "=")(1))
+        Next
         Assert.Equal(0, condenser.PRISAREN_Execute())
+        Assert.Equal("", condenser.PRISAREN_OutConnLL(1))
+        Assert.Equal(0.0, condenser.PRISAREN_OutQcds(1))
         Assert.True(condenser.PRISAREN_Qcoil > 0)
         Assert.InRange(condenser.PRISAREN_RTLDS, 120.0, 220.0)
         Assert.Equal(condenser.PRISAREN_OutConnHG(1), condenser.PRISAREN_OutConnHGList(1, 0))
@@ -121,6 +128,8 @@ Public Class JobTests
         Assert.Equal(condenser.PRISAREN_OutConnLL(1), condenser.PRISAREN_OutConnLLList(1, 0))
         Assert.Equal(condenser.PRISAREN_OutConnLLFPM(1, 0), condenser.PRISAREN_OutConnLLFPM(1, count - 1))
         Assert.Equal("", condenser.PRISAREN_OutConnLLList(3, 0))
+        Assert.Equal("", condenser.PRISAREN_OutConnLLList(0, 0))
+        Assert.Equal(0, condenser.PRISAREN_OutConnLLListCount())
         Assert.ThrowsAny(Of Exception)(Sub() condenser.PRISAREN_SetCoilIndex = 3)
     End Sub
 
