@@ -159,8 +159,8 @@ Module Bessel
                 arrx(I) = arrx(I - 1) * rr
             Next I
 
-            ' Only n = 1 gets its own polynomial; every other n, including 0 and 2, uses the
-            ' second one.
+            ' n = 1 gets its own polynomial and n = 0 the second one; orders of 2 and up follow
+            ' from those two by the recurrence below.
             If var_n = 1 Then
                 rk = rp * (1.2533141 _
                     + 0.4699927 * arrx(0) - 0.1468583 * arrx(1) _
@@ -177,6 +177,16 @@ Module Bessel
                     - 0.52472773 * arrx(6) + 0.55753684 * arrx(7) _
                     - 0.42626329 * arrx(8) + 0.21845181 * arrx(9) _
                     - 0.066809767 * arrx(10) + 0.009189383 * arrx(11)) * lx
+            End If
+            If var_n >= 2 Then
+                rs = rk
+                gz = calc_k_bessel(var_x, 1)
+                ' K(i) = 2(i-1)/x * K(i-1) + K(i-2), from K(0) in rs and K(1) in gz.
+                For I = 2 To CShort(var_n)
+                    rk = 2 * (I - 1) * gz / var_x + rs
+                    rs = gz
+                    gz = rk
+                Next I
             End If
         Else
             rr = var_x / 2.0#

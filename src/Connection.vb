@@ -137,9 +137,16 @@ Module Connection
             End If
 
         Catch ex As Exception
-            ' The error is only printed. The function returns whatever ConnSize held at the
-            ' failure, and the lists may be unchanged or partly filled.
+            ' The error is printed, and the function returns False with each list as for no
+            ' valid size.
             Debug.Print(VB6.TabLayout("Error in ConnSize()", Err.Number & Err.Description))
+            ConnSize = False
+            colConnList.Clear()
+            colConnListFPM.Clear()
+            colConnListDelT.Clear()
+            colConnList.Add("None", "0")
+            colConnListFPM.Add(0.0, "0")
+            colConnListDelT.Add(0.0, "0")
         End Try
 
     End Function

@@ -6,11 +6,11 @@ Module MartinelliNelsonFunction
     ''' <summary>
     ''' Only indices 1 to 6 are filled; index 0 is never used.
     ''' </summary>
-    Private MN_X(7) As Double
+    Private MN_X(6) As Double
     ''' <summary>
     ''' Only indices 1 to 12 are filled; index 0 is never used.
     ''' </summary>
-    Private MN_Y(13) As Double
+    Private MN_Y(12) As Double
     ''' <summary>
     ''' Indexed (row, column) = (MN_Y index, MN_X index), both starting at 1, to match the Z(j, i)
     ''' order used in X2D_LINT_VB.
