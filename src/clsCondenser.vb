@@ -59,7 +59,7 @@ Public Class clsCondenser
     Private mcolOutConnLL As Collection
     Private mcolOutConnDL As Collection
     ''' <summary>
-    ''' Connection data per output slot. ClearOutCollections fills slots 1 to 10, and the run code
+    ''' Connection data per output slot. ClearOutCollections fills slots 0 to 10, and the run code
     ''' writes slots 1 and 2.
     ''' </summary>
     Private mcolOutConnHGList(10) As Collection
