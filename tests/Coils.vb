@@ -10,12 +10,17 @@ Friend Module Coils
 
     Function Coil(ByVal ParamArray settings() As String) As clsCondenser
         Dim result As New clsCondenser
-        For Each setting As String In BaseSettings.Concat(settings)
-            Dim pos As Integer = InStr(setting, "=")
-            CallByName(result, "PRISAREN_" & Left(setting, pos - 1), CallType.Let, Mid(setting, pos + 1))
-        Next
+        Apply(result, BaseSettings.Concat(settings).ToArray())
         Return result
     End Function
+
+    ' Sets each "Name=Value" on a clsCondenser that already exists, in order.
+    Sub Apply(ByVal condenser As clsCondenser, ByVal ParamArray settings() As String)
+        For Each setting As String In settings
+            Dim pos As Integer = InStr(setting, "=")
+            CallByName(condenser, "PRISAREN_" & Left(setting, pos - 1), CallType.Let, Mid(setting, pos + 1))
+        Next
+    End Sub
 
     Function Errors(ByVal condenser As clsCondenser) As String()
         Return Enumerable.Range(1, condenser.PRISAREN_OutErrors_Count).Select(Function(i) condenser.PRISAREN_OutErrors(i)).ToArray()

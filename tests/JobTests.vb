@@ -93,9 +93,7 @@ Public Class JobTests
         ' A Rate run first, on the same object: none of its results may stay with the desuperheater.
         Dim condenser = Coil()
         condenser.PRISAREN_Execute()
-        For Each setting As String In Desuperheater.Split(","c)
-            CallByName(condenser, "PRISAREN_" & Split(setting, "=")(0), CallType.Let, Split(setting, "=")(1))
-        Next
+        Apply(condenser, Desuperheater.Split(","c))
         Assert.Equal(0, condenser.PRISAREN_Execute())
         Assert.Equal("", condenser.PRISAREN_OutConnLL(1))
         Assert.Equal(0.0, condenser.PRISAREN_OutQcds(1))
