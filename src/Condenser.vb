@@ -141,20 +141,20 @@ Module Condenser
         If bSameEnd Then iPassz = 1
 
         'Select Case Counterflow or Crossflow code
-        If CondType = 0 Then
+        If CondType = CROSSFLOW Then
             ' Number of rows is only allowed between 1 and 3
             If Rows > 3 Then
-                RateCondenser = 5 'Error code
+                RateCondenser = ERROR_ILLEGAL_COILTYPE_ROWS
                 Exit Function           'Can't handle this request
             End If
-        ElseIf CondType = 1 Then
+        ElseIf CondType = COUNTERFLOW Then
             ' Three rows pass both checks; counterflow rejects fewer than three.
             If Rows < 3 Then
-                RateCondenser = 5
+                RateCondenser = ERROR_ILLEGAL_COILTYPE_ROWS
                 Exit Function
             End If
         Else
-            RateCondenser = 4    'A coil type other than Cross/CounterFlow was requested
+            RateCondenser = ERROR_ILLEGAL_COILTYPE    'A coil type other than Cross/CounterFlow was requested
             Exit Function
         End If
 
@@ -175,7 +175,7 @@ Module Condenser
             Case 717
                 GASMIX = "AMMONIA.FLD"
             Case Else
-                RateCondenser = 2    'A Non-valid refrigerant was passed.
+                RateCondenser = ERROR_ILLEGAL_REFRIGERANT    'A Non-valid refrigerant was passed.
                 Exit Function
         End Select
 
@@ -265,7 +265,7 @@ Module Condenser
         ITOTcds = ITOT - Ntsc
         A4 = A7 - A4T * FL / 144.0
         ' DX starts at 6 and is cleared only when the circuiting checks pass.
-        DX = 6
+        DX = ERROR_ILLEGAL_CIRCUITING
         If bSpecifyTubes = False Then
 
             'Use Selection Module variables to determine the number
@@ -305,15 +305,15 @@ Module Condenser
         ' over 6 circuits with FL = 48 and RBE = 0.2 give 11 * 4.2 - 0.2 = 46 ft.
         LCirc = (ITOT - Ntsc) / Ncirc * (FL / 12.0 + RBE) - RBE
 
-        DELR1 = 2 * fpi * (Sr - 3.14159 * (Dot + 2.0 * Yf) ^ 2 / (4.0 * Sf))
-        RELV2 = 3.14159 * (Dot + 2.0 * Yf) / Sf * (1 - fpi * Yf)
+        DELR1 = 2 * fpi * (Sr - PI * (Dot + 2.0 * Yf) ^ 2 / (4.0 * Sf))
+        RELV2 = PI * (Dot + 2.0 * Yf) / Sf * (1 - fpi * Yf)
         DELR12 = DELR1 + RELV2
         ' DELR0 is the fin share of the total outside surface, used in the surface effectiveness
         ' PHI1 below.
         DELR0 = DELR1 / DELR12
-        DELR2 = 3.14159 * dit / Sf
+        DELR2 = PI * dit / Sf
         CPRB1 = DELR12 / DELR2
-        VDELA = VDOT5 * (DELR1 * (1 - fpi * 0.006) / (1 - fpi * Yf) + RELV2 * (Sf - (Dot + 0.012)) / (Sf - (Dot + 2.0 * Yf))) / DELR12
+        VDELA = VDOT5 * (DELR1 * (1 - fpi * YFBASE) / (1 - fpi * Yf) + RELV2 * (Sf - (Dot + 2 * YFBASE)) / (Sf - (Dot + 2.0 * Yf))) / DELR12
 
         SUP = 0
         A14 = Rows * Sr * (1 + SUP / 100)
@@ -331,13 +331,13 @@ Module Condenser
         'Tube wall resistance
         C7 = CPRB1 * Dot / (24.0 * Kt) * Math.Log(Dot / dit)
         UOA1 = DELR12 / (1 / HOEFF + OFF + CPRB1 * (1 / TU10 + IFF))
-        ' 4.5 * 0.243 = 1.0935 is the air capacity factor per CFM used throughout; the crossflow
+        ' 4.5 * CPA = 1.0935 is the air capacity factor per CFM used throughout; the crossflow
         ' formulas write it as 1.0935.
-        NTU1 = UOA1 * Rows / (4.5 * VDOT5 * 0.243)
+        NTU1 = UOA1 * Rows / (4.5 * VDOT5 * CPA)
         ' Condensing-side capacity is treated as unlimited here, so effectiveness is 1 - e^-NTU.
-        EFF1 = 1 - 2.718281828 ^ (-NTU1)
+        EFF1 = 1 - E ^ (-NTU1)
         'Initial capacity estimate
-        Qd = 4.5 * VDOT3 * 0.243 * EFF1 * (Tcond - Ta1)
+        Qd = 4.5 * VDOT3 * CPA * EFF1 * (Tcond - Ta1)
         ' Setting Qcds = 1 forces the first pass. The loop ends only when Qcds is within 0.5% of
         ' Qd, and Qd changes in the body only through Bessel.Converge; there is no iteration cap.
         Qcds = 1
@@ -347,27 +347,25 @@ Module Condenser
             ' saturated liquid.
             WR3 = Qd / (EnthIn - EnthLiq)
             WR2 = WR3 / Ncirc
-            ' 0.7853975 is pi/4, so GTube is mass flux per square foot of tube bore, with dit in
-            ' inches.
-            GTube = 144.0 * WR2 / (0.7853975 * dit ^ 2)
-            ' 0.0509296 = 144 / (3600 * 0.7853975), which gives velocity in ft/s from lb/hr,
-            ' density and dit in inches. The liquid velocity below uses the same factor written as
-            ' 576 / 11309.724.
-            VelSup = 0.05092962480782024 / (RhoSup * dit ^ 2) * WR2
+            ' GTube is mass flux per square foot of tube bore, with dit in inches.
+            GTube = 144.0 * WR2 / (PI / 4 * dit ^ 2)
+            ' 576 / (3600 * PI) = 144 / (3600 * PI / 4) gives velocity in ft/s from lb/hr, density
+            ' and dit in inches.
+            VelSup = 576 / (3600 * PI) / (RhoSup * dit ^ 2) * WR2
             Re2 = 3600.0 * RhoSup * VelSup * dit / (12.0 * MuSup)
             ' GAMMA is the Blasius exponent in every friction factor here and also sets the
             ' Martinelli exponents below, so changing it affects both.
             GAMMA = 0.25
             fSup = 0.3164 / Re2 ^ GAMMA
-            ' 9264.96 = 2 * 32.17 * 144, which turns the Darcy velocity head into psi, so DPDLSup
-            ' is psi per foot of tube.
-            DPDLSup = fSup / (dit / 12.0) * (RhoSup * VelSup ^ 2) / 9264.960000000001
-            VelLiq = 576.0 * WR2 / 11309.724 / (RhoLiq * dit ^ 2)
+            ' 2 * GC * 144 turns the Darcy velocity head into psi, so DPDLSup is psi per foot of
+            ' tube.
+            DPDLSup = fSup / (dit / 12.0) * (RhoSup * VelSup ^ 2) / (2 * GC * 144)
+            VelLiq = 576.0 * WR2 / (3600 * PI) / (RhoLiq * dit ^ 2)
             ' This is the same mass flux taken as all liquid, so Re scales by the viscosity ratio
             ' alone.
             ReLiq = MuSup / MuLiq * Re2
             fLiq = 0.3164 / ReLiq ^ GAMMA
-            DPDLLiq = fLiq / (dit / 12.0) * (RhoLiq * VelLiq ^ 2) / 9264.960000000001
+            DPDLLiq = fLiq / (dit / 12.0) * (RhoLiq * VelLiq ^ 2) / (2 * GC * 144)
             PrSup = CpSup * MuSup / KSup
             ' Dittus-Boelter form with the heating exponent 0.4.
             hSup = 0.023 * KSup / (dit / 12.0) * PrSup ^ 0.4 * Re2 ^ 0.8
@@ -376,7 +374,7 @@ Module Condenser
             UOASup = DELR12 / (D30 + C7 + OFF + CPRB1 * (1 / hSup + IFF))
             'Desuperheating capacity
             QSup = WR3 * (EnthIn - EnthVap)
-            If CondType = 0 Then
+            If CondType = CROSSFLOW Then
                 ' iLoop is also the counter of the quality loops below, so it is reset to 1 before
                 ' each Converge sequence.
                 iLoop = 1
@@ -388,7 +386,7 @@ Module Condenser
                     ' is air capacity over refrigerant capacity.
                     CRSup = 1.0935 * VDOT5 * ASupTry / (WR3 * (EnthIn - EnthVap) / (Trv40 - Tdew))
                     NTUSup = UOASup * Rows / (1.0935 * VDOT5)
-                    EffSup = (1 - 2.718281828 ^ (-CRSup * (1 - 2.718281828 ^ (-NTUSup)))) / CRSup
+                    EffSup = (1 - E ^ (-CRSup * (1 - E ^ (-NTUSup)))) / CRSup
                     DTAirSup = EffSup * DTIn
                     QSupCalc = 1.0935 * VDOT5 * ASupTry * DTAirSup
                     ' The area is scaled by required over calculated duty until the two agree
@@ -399,10 +397,10 @@ Module Condenser
                 ASup = ASupTry
                 LSup = ASup / A4 * LCirc
                 RowsCond = Rows
-            ElseIf CondType = 1 Then
+            ElseIf CondType = COUNTERFLOW Then
                 ' In counterflow the superheated vapor meets the warmest air, so this zone sees
                 ' air from TAirSupIn up to the estimated leaving LDBEst.
-                LDBEst = Ta1 + Qd / (4.5 * VDOT3 * 0.243)
+                LDBEst = Ta1 + Qd / (4.5 * VDOT3 * CPA)
                 ' The air rise across the zone is its share of the duty, e.g. LDBEst = 115, Ta1 =
                 ' 95 and QSup/Qd = 0.15 give TAirSupIn = 112.
                 TAirSupIn = LDBEst - QSup / Qd * (LDBEst - Ta1)
@@ -415,12 +413,12 @@ Module Condenser
                 If CRSup > 0.998 And CRSup < 1.002 Then
                     NTUSup = EffSup / (1 - EffSup)
                 End If 'LOPITAL's rule for 0 denominator
-                RowsSup = NTUSup * 4.5 * VDOT5 * 0.243 / UOASup
+                RowsSup = NTUSup * 4.5 * VDOT5 * CPA / UOASup
                 ' Tubes per row per circuit, times the rows used, times the length each tube adds.
                 LSup = (RBE + FL / 12.0) * (ITOTcds / (Ncirc * Rows) * RowsSup)
                 RowsCond = Rows - RowsSup
             Else
-                RateCondenser = 4    'A coil type other than Cross/CounterFlow was requested
+                RateCondenser = ERROR_ILLEGAL_COILTYPE    'A coil type other than Cross/CounterFlow was requested
                 Exit Function
             End If
             DPSup = LSup * DPDLSup
@@ -450,7 +448,7 @@ Module Condenser
             ' all-vapor ends get half weight and the nine interior points full weight.
             hCond = (0.5 * (hLiq + hVap) + SumHTP) / 10.0
             UOACond = DELR12 / (1 / HOEFF + C7 + OFF + CPRB1 * (1 / hCond + IFF))
-            NTUCond = UOACond * RowsCond / (4.5 * VDOT5 * 0.243)
+            NTUCond = UOACond * RowsCond / (4.5 * VDOT5 * CPA)
             GLIDEi = Tdew - NistRefrigerants.NISTLiquidSatTemperature(Psat)
             Pcrit = NistRefrigerants.NISTCriticalPressure()
             PRed = Psat / Pcrit
@@ -469,33 +467,33 @@ Module Condenser
             ' This equals the ReVap above, since RhoVap * VelVap = RhoSup * VelSup.
             ReVap = 3600.0 * RhoVap * VelVap * dit / (12.0 * MuVap)
             fVap = 0.3164 / ReVap ^ GAMMA
-            DPDLVap = fVap / (dit / 12.0) * (RhoVap * VelVap ^ 2) / 9264.960000000001
+            DPDLVap = fVap / (dit / 12.0) * (RhoVap * VelVap ^ 2) / (2 * GC * 144)
             ' The two-phase multipliers get the same trapezoid weighting, with the liquid end at 1
             ' and the vapor end at DPDLVap / DPDLLiq.
             DPCond = (SumPhi + (1 + DPDLVap / DPDLLiq) * 0.5) / 10.0 * DPDLLiq * LCond
             ' The two-phase drop carries a 10% margin.
-            DPCond = DPCond * 1.1
+            DPCond = DPCond * ZZ
             PCondOut = PSupOut - DPCond
             Trq20 = NistRefrigerants.NISTLiquidSatTemperature(PCondOut)
-            If CondType = 0 Then
+            If CondType = CROSSFLOW Then
                 ' The remaining duty heats the air over the face left after ASup, so ASup must
                 ' stay below A4.
                 TAirCondOut = Ta1 + (Qd - QSup) / (1.0935 * VDOT5 * (A4 - ASup))
                 CRCond = (TDewOut - Trq20) / (TAirCondOut - Ta1)
-                EffCond = (1 - 2.718281828 ^ (-CRCond * (1 - 2.718281828 ^ (-NTUCond)))) / CRCond
-                QCond = EffCond * (TDewOut - Ta1) * 4.5 * 0.243 * VDOT5 * (A4 - ASup)
-            ElseIf CondType = 1 Then
+                EffCond = (1 - E ^ (-CRCond * (1 - E ^ (-NTUCond)))) / CRCond
+                QCond = EffCond * (TDewOut - Ta1) * 4.5 * CPA * VDOT5 * (A4 - ASup)
+            ElseIf CondType = COUNTERFLOW Then
                 ' Condensing air runs from Ta1 in to TAirSupIn, where the desuperheat zone begins.
                 CRCond = (TDewOut - Trq20) / (TAirSupIn - Ta1)
                 If CRCond > 0.998 And CRCond < 1.002 Then
                     EffCond = NTUCond / (1 + NTUCond)
                 Else
-                    EffCond = (1 - 2.718281828 ^ (-NTUCond * (1 - CRCond))) / (1 - CRCond * 2.718281828 ^ (-NTUCond * (1 - CRCond)))
+                    EffCond = (1 - E ^ (-NTUCond * (1 - CRCond))) / (1 - CRCond * E ^ (-NTUCond * (1 - CRCond)))
                 End If
                 DTCond = TDewOut - Ta1
-                QCond = EffCond * DTCond * 4.5 * VDOT3 * 0.243
+                QCond = EffCond * DTCond * 4.5 * VDOT3 * CPA
             Else
-                RateCondenser = 4    'A coil type other than Cross/CounterFlow was requested
+                RateCondenser = ERROR_ILLEGAL_COILTYPE    'A coil type other than Cross/CounterFlow was requested
                 Exit Function
             End If
             Qcds = QCond + QSup
@@ -503,17 +501,17 @@ Module Condenser
         Loop
 
         ' DPMax is only reported in the message.
-        DPMax = NistRefrigerants.NISTLiquidSatPressure(Tbub) - NistRefrigerants.NISTLiquidSatPressure(Tbub - 0.25 * (Tbub - Ta1))
+        DPMax = NistRefrigerants.NISTLiquidSatPressure(Tbub) - NistRefrigerants.NISTLiquidSatPressure(Tbub - DELTATRMAX * (Tbub - Ta1))
         ' The target is Tbub less a quarter of Tbub - Ta1, e.g. Tbub 120 and Ta1 95 give 113.75.
         ' Capacity outputs stay at -1 on this exit.
-        If Trq20 < Tbub - 0.25 * (Tbub - Ta1) Then
-            DX = 1
+        If Trq20 < Tbub - DELTATRMAX * (Tbub - Ta1) Then
+            DX = ERROR_EXCEEDED_MAXPD
             strCR = vbCrLf
             strMsg = "     == ERROR  ==" & strCR & " Leaving Ref Liquid Temp < Ideal Bubble Pt Target Temp" & strCR &
-                Bessel.RFormat(Trq20, 7, 2) & " <" & Bessel.RFormat(Tbub - 0.25 * (Tbub - Ta1), 7, 2) & strCR & strCR &
+                Bessel.RFormat(Trq20, 7, 2) & " <" & Bessel.RFormat(Tbub - DELTATRMAX * (Tbub - Ta1), 7, 2) & strCR & strCR &
                 "  (Tr20i - DeltaTrmax * (Tr20i - Ta1))" & strCR &
-                Bessel.RFormat(Tbub - 0.25 * (Tbub - Ta1), 7, 2) & " = " & Bessel.RFormat(Tbub, 7, 2) & " - " &
-                Bessel.RFormat(0.25, 7, 2) & " * (" & Bessel.RFormat(Tbub, 7, 2) & " - " & Bessel.RFormat(Ta1, 7, 2) & ")" &
+                Bessel.RFormat(Tbub - DELTATRMAX * (Tbub - Ta1), 7, 2) & " = " & Bessel.RFormat(Tbub, 7, 2) & " - " &
+                Bessel.RFormat(DELTATRMAX, 7, 2) & " * (" & Bessel.RFormat(Tbub, 7, 2) & " - " & Bessel.RFormat(Ta1, 7, 2) & ")" &
                 strCR & strCR & "Calculated RefPD = " & Bessel.RFormat(DPMax, 7, 2)
             Debug.Print(strMsg)
             RateCondenser = DX
@@ -550,7 +548,7 @@ Module Condenser
             Else
                 ' This is the integer part of the all-liquid velocity over 6. Because Ncsc must
                 ' exceed it, the per-circuit liquid velocity is always below 6 ft/s.
-                MinScCirc = CInt(Int(0.05092962480782024 / (RhoLiq20 * dit ^ 2) * Wr / 6.0))
+                MinScCirc = CInt(Int(576 / (3600 * PI) / (RhoLiq20 * dit ^ 2) * Wr / MAX_SC_TV))
                 Globals_Calcs.numCirOptions = Selection.ValidCircuitOptions(Ntsc, Globals_Calcs.NcircArray, iPassz)
             End If
             ' 9999 forces entry. Options are tried from the last index down, and the first with a
@@ -558,28 +556,28 @@ Module Condenser
             ' the last circuit count evaluated remain.
             DelPrsc = 9999
             iOpt = Globals_Calcs.numCirOptions
-            Do While Not iOpt = 0 And DelPrsc > 12
+            Do While Not iOpt = 0 And DelPrsc > MAX_SC_DELPD
                 Ncsc = Globals_Calcs.NcircArray(iOpt)
                 If Ncsc > MinScCirc Then
                     WrSc = Wr / Ncsc
                     PrLiq20 = CpLiq20 * MuLiq20 / KLiq20
-                    VelSc = 0.05092962480782024 / (RhoLiq20 * dit ^ 2) * WrSc
+                    VelSc = 576 / (3600 * PI) / (RhoLiq20 * dit ^ 2) * WrSc
                     ReSc = 3600.0 * RhoLiq20 * VelSc * dit / (12.0 * MuLiq20)
                     hSc = 0.023 * KLiq20 / (dit / 12.0) * PrLiq20 ^ 0.4 * ReSc ^ 0.8
                     UOASc = DELR12 / (D30 + C7 + OFF + CPRB1 * (1 / hSc + IFF))
-                    NTUSc = UOASc * Rows / (4.5 * VDOT5 * 0.243)
+                    NTUSc = UOASc * Rows / (4.5 * VDOT5 * CPA)
                     ' WrSc * Ncsc is the total flow Wr, and A7 - A4 is the subcooler face area.
-                    CRSc = 4.5 * VDOT5 * 0.243 * (A7 - A4) / (WrSc * Ncsc * CpLiq20)
-                    If CondType = 0 Then
-                        EffSc = (1 - 2.718281828 ^ (-CRSc * (1 - 2.718281828 ^ (-NTUSc)))) / CRSc
-                    ElseIf CondType = 1 Then
+                    CRSc = 4.5 * VDOT5 * CPA * (A7 - A4) / (WrSc * Ncsc * CpLiq20)
+                    If CondType = CROSSFLOW Then
+                        EffSc = (1 - E ^ (-CRSc * (1 - E ^ (-NTUSc)))) / CRSc
+                    ElseIf CondType = COUNTERFLOW Then
                         If CRSc > 0.998 And CRSc < 1.002 Then
                             EffSc = NTUSc / (1 + NTUSc)
                         Else
-                            EffSc = (1 - 2.718281828 ^ (-NTUSc * (1 - CRSc))) / (1 - CRSc * 2.718281828 ^ (-NTUSc * (1 - CRSc)))
+                            EffSc = (1 - E ^ (-NTUSc * (1 - CRSc))) / (1 - CRSc * E ^ (-NTUSc * (1 - CRSc)))
                         End If
                     Else
-                        RateCondenser = 4
+                        RateCondenser = ERROR_ILLEGAL_COILTYPE
                         Exit Function
                     End If
                     DTSc = Trq20 - Ta1
@@ -590,32 +588,32 @@ Module Condenser
                     RhoSc = NistRefrigerants.NISTLiquidDensity(TScAvg)
                     KSc = NistRefrigerants.NISTLiquidConductivity(TScAvg)
                     PrSc = CpSc * MuSc / KSc
-                    VelSc2 = 0.05092962480782024 / (RhoSc * dit ^ 2) * WrSc
+                    VelSc2 = 576 / (3600 * PI) / (RhoSc * dit ^ 2) * WrSc
                     ReSc2 = 3600.0 * RhoSc * VelSc2 * dit / (12.0 * MuSc)
                     hSc2 = 0.023 * KSc / (dit / 12.0) * PrSc ^ 0.4 * ReSc2 ^ 0.8
                     UOASc2 = DELR12 / (D30 + C7 + OFF + CPRB1 * (1 / hSc2 + IFF))
-                    NTUSc2 = UOASc2 * Rows / (4.5 * VDOT5 * 0.243)
-                    CRSc2 = 4.5 * VDOT5 * 0.243 * (A7 - A4) / (WrSc * Ncsc * CpSc)
-                    If CondType = 0 Then
-                        EffSc2 = (1 - 2.718281828 ^ (-CRSc2 * (1 - 2.718281828 ^ (-NTUSc2)))) / CRSc2
-                    ElseIf CondType = 1 Then
+                    NTUSc2 = UOASc2 * Rows / (4.5 * VDOT5 * CPA)
+                    CRSc2 = 4.5 * VDOT5 * CPA * (A7 - A4) / (WrSc * Ncsc * CpSc)
+                    If CondType = CROSSFLOW Then
+                        EffSc2 = (1 - E ^ (-CRSc2 * (1 - E ^ (-NTUSc2)))) / CRSc2
+                    ElseIf CondType = COUNTERFLOW Then
                         If CRSc2 > 0.998 And CRSc2 < 1.002 Then
                             EffSc2 = NTUSc2 / (1 + NTUSc2)
                         Else
-                            EffSc2 = (1 - 2.718281828 ^ (-NTUSc2 * (1 - CRSc2))) / (1 - CRSc2 * 2.718281828 ^ (-NTUSc2 * (1 - CRSc2)))
+                            EffSc2 = (1 - E ^ (-NTUSc2 * (1 - CRSc2))) / (1 - CRSc2 * E ^ (-NTUSc2 * (1 - CRSc2)))
                         End If
                     Else
-                        RateCondenser = 4
+                        RateCondenser = ERROR_ILLEGAL_COILTYPE
                         Exit Function
                     End If
                     DTSc = Trq20 - Ta1
-                    Qsub = 4.5 * VDOT5 * 0.243 * (A7 - A4) * DTSc * EffSc2
+                    Qsub = 4.5 * VDOT5 * CPA * (A7 - A4) * DTSc * EffSc2
                     Qcoil = Qcds + Qsub
                     LSc = Ntsc / Ncsc * (FL / 12.0 + RBE) - RBE
                     fSc = 0.3164 / ReSc2 ^ GAMMA
                     ' Unlike the gradients above, this includes the circuit length, so DelPrsc is
                     ' psi for the whole circuit.
-                    DelPrsc = fSc / (dit / 12.0) * (RhoSc * LSc * VelSc2 ^ 2) / 9264.960000000001
+                    DelPrsc = fSc / (dit / 12.0) * (RhoSc * LSc * VelSc2 ^ 2) / (2 * GC * 144)
                     Trq10 = Trq20 - Qsub / (Wr * CpSc)
                 End If
                 iOpt = iOpt - 1
@@ -630,7 +628,7 @@ Module Condenser
 
         APD = FinCalcs.CalcAPD(TubeOD, finSur, fpi, Rows, VDELA)
         ' Air temperature rise over the full airflow, e.g. 60000 BTUH at 5000 CFM adds about 11 F.
-        LDB = Ta1 + Qcoil / (CFM * 4.5 * 0.243)
+        LDB = Ta1 + Qcoil / (CFM * 4.5 * CPA)
         DelPrcds = DPCond + DPSup
         Prq20 = Psat - DelPrcds
         Prq10 = Prq20 - DelPrsc
@@ -667,14 +665,14 @@ Module Condenser
                 MuConn = NistRefrigerants.NISTLiquidViscosity(Trq10)
             End If
             ' The ConnSize result is not used; only the filled collections matter.
-            If Connection.ConnSize(strcolConnLLList, dblcolConnLLFPM, dblcolConnLLDelT, ConnTube, Wr, PHASE_LIQUID, Trq10, Prq10, RhoConn, MuConn, 400.0, 2.0, 0.0) Then
+            If Connection.ConnSize(strcolConnLLList, dblcolConnLLFPM, dblcolConnLLDelT, ConnTube, Wr, PHASE_LIQUID, Trq10, Prq10, RhoConn, MuConn, MAX_CONN_LL_FPM, MAX_CONN_LL_DT, 0.0) Then
             End If
             If bScSpecTubes Then
                 ' The line between condenser and subcooler is sized at the condensing-zone outlet.
-                If Connection.ConnSize(strcolConnDLList, dblcolConnDLFPM, dblcolConnDLDelT, ConnTube, Wr, PHASE_LIQUID, Trq20, Prq20, RhoLiq20, MuLiq20, 150.0, 9999.0, 0.0) Then
+                If Connection.ConnSize(strcolConnDLList, dblcolConnDLFPM, dblcolConnDLDelT, ConnTube, Wr, PHASE_LIQUID, Trq20, Prq20, RhoLiq20, MuLiq20, MAX_CONN_DL_FPM, 9999.0, 0.0) Then
                 End If
             End If
-            If Connection.ConnSize(strcolConnHGList, dblcolConnHGFPM, dblcolConnHGDelT, ConnTube, Wr, PHASE_VAPOR, Trv40, Psat, RhoIn, MuIn, 4000.0, 1.5, 1000.0) Then
+            If Connection.ConnSize(strcolConnHGList, dblcolConnHGFPM, dblcolConnHGDelT, ConnTube, Wr, PHASE_VAPOR, Trv40, Psat, RhoIn, MuIn, MAX_CONN_HG_FPM, MAX_CONN_HG_DT, MIN_CONN_HG_FPM) Then
             End If
         End If
         DelPrCoil = DelPrcds + DelPrsc
@@ -684,7 +682,7 @@ Module Condenser
 ErrorHandler:
         ' Codes above 20000 mean a trapped runtime error.
         Debug.Print(VB6.TabLayout("Error in RateCondenser()", Err.Number & Err.Description))
-        RateCondenser = 20000 + Err.Number
+        RateCondenser = ERROR_VB_ERROR + Err.Number
 
     End Function
 

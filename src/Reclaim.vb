@@ -12,9 +12,7 @@ Module Reclaim
 
         'does desuperheat-reheat coil calculations
 
-        Const cQRZMALLRECO As Integer = 2
         Const cQNOREHEATCOIL As Integer = 4
-        Const cRefERROR As Integer = 20000
         Const cSMALLRECO As Integer = 18200
         Const cRECOSMALLQ As Integer = 18210
         Const cRECOQMORTHANREHEAT As Integer = 18220
@@ -23,15 +21,15 @@ Module Reclaim
         ' Types 0 and 1 have no reclaim coil, 2 selects desuperheat and 3 selects reheat. Any
         ' other value falls through as desuperheat.
         Select Case CondType
-            Case Is = 0
+            Case Is = CC_CROSSFLOW
                 DesuperReheat = cQNOREHEATCOIL
                 Exit Function
-            Case Is = 1
+            Case Is = CC_COUNTERFLOW
                 DesuperReheat = cQNOREHEATCOIL
                 Exit Function
-            Case Is = 2
+            Case Is = CC_DESUPERHEATER
                 bReheatCoil = False
-            Case Is = 3
+            Case Is = CC_REHEAT
                 bReheatCoil = True
         End Select
 
@@ -144,7 +142,7 @@ Module Reclaim
                 RefSub = "AMMONIA.FLD"
 
             Case Else
-                DesuperReheat = cQRZMALLRECO
+                DesuperReheat = ERROR_ILLEGAL_REFRIGERANT
                 Exit Function
         End Select
         gsNistLoc = GetThePath()
@@ -158,7 +156,7 @@ Module Reclaim
 
         ' Circuit options must exceed CStmin. It grows with Wr and shrinks as dit or vapor density
         ' rise.
-        CStmin = Wr * 4.0# * 144.0# / (294052.82399999996 * dit ^ 2 * vapDenv1)
+        CStmin = Wr * 4.0# * 144.0# / (3600 * VMAXDS * PI * dit ^ 2 * vapDenv1)
 
         Rows = 0
         fpi = 15
@@ -169,7 +167,7 @@ Module Reclaim
         ' A row is added only while 14 fpi, the densest fin setting, still falls short of Qmaxdso.
         ' The 0 and 1 seeds force the first pass. Stopping at 6 rows while still short sets no
         ' status code.
-        Do While Qdso < Qmaxdso And fpi >= 14 And Rows < 6
+        Do While Qdso < Qmaxdso And fpi >= MAX_FPI_DSR And Rows < MAX_ROWS_DSR
             Rows = Rows + 1
             tpfMax = FH / Sf
             ' CInt rounds to nearest, with .5 going to even. FH 24, Sf 1.5 and 2 rows give 32
@@ -198,16 +196,16 @@ Module Reclaim
                 Qmaxdso = 0.0#
                 ' Fins are thinned from 14 down to 6 fpi while the coil still exceeds Qmaxdso. The
                 ' swapped seeds force the first pass.
-                Do While fpi > 6 And Qdso > Qmaxdso
+                Do While fpi > MIN_FPI_DSR And Qdso > Qmaxdso
                     fpi = fpi - 1
                     ' Feet of tube per circuit, with one return bend fewer than tubes. 32 tubes, 4
                     ' circuits, FL 48 and RBE 0.5 give 8 x 4.5 - 0.5 = 35.5.
                     CircLength = (NumTubes - Ntsc) / Ncirc * (FL / 12.0# + RBE) - RBE
-                    AreaFin = 2 * fpi * (Sr - 3.14159 * (Dot + 2.0# * Yf) ^ 2 / (4.0# * Sf))
-                    AreaPrime = 3.14159 * (Dot + 2.0# * Yf) / Sf * (1.0# - fpi * Yf)
+                    AreaFin = 2 * fpi * (Sr - PI * (Dot + 2.0# * Yf) ^ 2 / (4.0# * Sf))
+                    AreaPrime = PI * (Dot + 2.0# * Yf) / Sf * (1.0# - fpi * Yf)
                     AreaOut = AreaFin + AreaPrime
                     FinRatio = AreaFin / AreaOut
-                    AreaIn = 3.14159 * dit / Sf
+                    AreaIn = PI * dit / Sf
                     AreaRatio = AreaOut / AreaIn
                     Rair = 1.0# / FinCalcs.CalcHT(TubeOD, finSur, fpi, Rows, FaceVel)
                     PctDepth = 0.0#
@@ -223,7 +221,7 @@ Module Reclaim
                     ' Calc_FinEff. From here on it is the tube-wall term in Uoxi.
                     HTCxi = AreaRatio * Dot / (24.0# * Kt) * Math.Log(Dot / dit)
                     WrCirc = Wr / Ncirc
-                    Gref = 144.0# * WrCirc / (0.7853975 * dit ^ 2)
+                    Gref = 144.0# * WrCirc / (PI / 4 * dit ^ 2)
                     Tcond2 = Tcond
                     Trvavg = Trv40
                     PS = NISTVaporSatPressure(Tcond)
@@ -237,13 +235,13 @@ Module Reclaim
                         KVap = NISTSuperheatedConductivity(Trvavg, PS)
                         CpVap = NISTSuperheatedSpecificHeat(Trvavg, PS)
                         visVap = NISTSuperheatedViscosity(Trvavg, PS)
-                        vel2 = 0.05092962480782024 / (denVap * dit ^ 2) * WrCirc
+                        vel2 = 576 / (3600 * PI) / (denVap * dit ^ 2) * WrCirc
                         Re = 3600.0# * denVap * vel2 * dit / (12.0# * visVap)
                         FricExp = 0.25
                         FricFactor = 0.3164 / Re ^ FricExp
-                        DPperFt = FricFactor / (dit / 12.0#) * (denVap * vel2 ^ 2) / 9264.960000000001
+                        DPperFt = FricFactor / (dit / 12.0#) * (denVap * vel2 ^ 2) / (2 * GC * 144)
                         Pr = CpVap * visVap / KVap
-                        Href = 0.026449999999999998 * KVap / (dit / 12.0#) * Pr ^ 0.4 * Re ^ 0.8
+                        Href = 0.023 * ZZZ * KVap / (dit / 12.0#) * Pr ^ 0.4 * Re ^ 0.8
                         If bReheatCoil Then
                             HvapIn = NISTSuperheatedEnthalpy(Trv40, PS)
                             HvapSat = NISTVaporEnthalpy(Tcond2)
@@ -265,9 +263,9 @@ Module Reclaim
                         Uoxi = AreaOut / (Uair + HTCxi + OFF + AreaRatio * (1.0# / Href + IFF))
                         ITD = Trv40 - Ta1
                         NTU = Uoxi * Rows / (1.0935 * FaceVel)
-                        Effect = (1.0# - 2.718281828 ^ (-CapRatio * (1.0# - 2.718281828 ^ (-NTU)))) / CapRatio
+                        Effect = (1.0# - E ^ (-CapRatio * (1.0# - E ^ (-NTU)))) / CapRatio
                         dTair = Effect * ITD
-                        ' 1.0935 equals the 4.5 x 0.243 used for LDB, and FaceVel x Aefr is the
+                        ' 1.0935 equals the 4.5 x CPA used for LDB, and FaceVel x Aefr is the
                         ' airflow, so LDB works out to Ta1 + dTair.
                         Qdso = 1.0935 * FaceVel * Aefr * dTair
                         ' The air rise is scaled by CapRatio, so a 10 degree rise at CapRatio 3
@@ -300,13 +298,13 @@ Module Reclaim
                 DesuperReheat = cSMALLRECO
             End If
             If Qdso > Qmaxdso Then
-                If Rows = rowsmin And fpi = 6 Then
+                If Rows = rowsmin And fpi = MIN_FPI_DSR Then
                     DesuperReheat = cRECOSMALLQ
                 End If
             End If
         Else
             If Qdso > Qmaxdso Then
-                If Rows = rowsmin And fpi = 6 Then
+                If Rows = rowsmin And fpi = MIN_FPI_DSR Then
                     DesuperReheat = cRECOQMORTHANREHEAT
                 End If
             End If
@@ -317,7 +315,7 @@ Module Reclaim
             ' average.
             denVapConn = NISTSuperheatedDensity(Trv40, PS)
             visVapConn = NISTSuperheatedViscosity(Trv40, PS)
-            If Connection.ConnSize(strcolConnHGList, dblcolConnHGFPM, dblcolConnHGDelT, ConnTube, Wr, 2, Trv40, PS, denVapConn, visVapConn, 4000.0#, 1.5, 1000.0#) Then
+            If Connection.ConnSize(strcolConnHGList, dblcolConnHGFPM, dblcolConnHGDelT, ConnTube, Wr, PHASE_VAPOR, Trv40, PS, denVapConn, visVapConn, MAX_CONN_HG_FPM, MAX_CONN_HG_DT, MIN_CONN_HG_FPM) Then
             End If
         End If
 
@@ -326,7 +324,7 @@ Module Reclaim
         DelPrTotal = DPperFt * CircLength
         DelPrcds = DelPrTotal
         APD = FinCalcs.CalcAPD(TubeOD, finSur, fpi, Rows, FaceVel)
-        LDB = Ta1 + Qdso / (CFM * 4.5 * 0.243)
+        LDB = Ta1 + Qdso / (CFM * 4.5 * CPA)
         RTLDS = TrOut
         Exit Function
 
@@ -334,7 +332,7 @@ L2:
         Debug.Print(VB6.TabLayout("Error in DeSuperReheat()", Err.Number & Err.Description))
         ' Error codes are 20000 plus Err.Number. Outputs assigned before the fault keep their
         ' values.
-        DesuperReheat = cRefERROR + Err.Number
+        DesuperReheat = ERROR_VB_ERROR + Err.Number
     End Function
 
 

@@ -3,7 +3,6 @@ Module Selection
         ' For each Num of rows in coil
         '   same end :  num circs between 2 and max (tdc,tpr)/4 with gap of 2: 2,4,6...
         '   return end - num circs between 1 and max (tdc,tpr)/4 with gap of 2: 1,3,5...
-        Const scMaxCircOptions = 20
         Dim circOption, numTubes, sameEndIn As Integer
         Dim index As Integer
         Const incrCircInc = 2
@@ -23,7 +22,7 @@ Module Selection
 
 
             End If
-            If circOption = scMaxCircOptions Then
+            If circOption = MAXCIROPTIONS Then
                 Exit For
             End If
 

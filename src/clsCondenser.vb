@@ -59,18 +59,18 @@ Public Class clsCondenser
     Private mcolOutConnLL As Collection
     Private mcolOutConnDL As Collection
     ''' <summary>
-    ''' Connection data per output slot. ClearOutCollections fills slots 0 to 10, and the run code
+    ''' Connection data per output slot. ClearOutCollections fills slots 0 to MAXCOILS, and the run code
     ''' writes slots 1 and 2.
     ''' </summary>
-    Private mcolOutConnHGList(10) As Collection
-    Private mcolOutConnLLList(10) As Collection
-    Private mcolOutConnDLList(10) As Collection
-    Private mcolOutConnHGFPM(10) As Collection
-    Private mcolOutConnLLFPM(10) As Collection
-    Private mcolOutConnDLFPM(10) As Collection
-    Private mcolOutConnHGDelT(10) As Collection
-    Private mcolOutConnLLDelT(10) As Collection
-    Private mcolOutConnDLDelT(10) As Collection
+    Private mcolOutConnHGList(MAXCOILS) As Collection
+    Private mcolOutConnLLList(MAXCOILS) As Collection
+    Private mcolOutConnDLList(MAXCOILS) As Collection
+    Private mcolOutConnHGFPM(MAXCOILS) As Collection
+    Private mcolOutConnLLFPM(MAXCOILS) As Collection
+    Private mcolOutConnDLFPM(MAXCOILS) As Collection
+    Private mcolOutConnHGDelT(MAXCOILS) As Collection
+    Private mcolOutConnLLDelT(MAXCOILS) As Collection
+    Private mcolOutConnDLDelT(MAXCOILS) As Collection
     Private mcolValidCircuits As Collection
     Private mcolValidScCircuits As Collection
     Private mcolALLErrors As Collection
@@ -1422,7 +1422,7 @@ Public Class clsCondenser
             PRISAREN_Execute = retVal
         Else
             ' 7 marks a fin surface that could not be found; it is reported below as 10007.
-            PRISAREN_Execute = 7
+            PRISAREN_Execute = ERROR_CANT_FIND_SURFACE
         End If
         ' A zero result leaves here. Every nonzero result falls through into ErrTrap, even a plain
         ' return code with no exception raised, so that it becomes a numbered message.
@@ -1434,17 +1434,17 @@ ErrTrap:
         ' Specified.". Any code of 100 or more is reported as 10008. A specific message added in
         ' the Select above, such as 18220, stays ahead of this one in the list.
         If Err.Number > 0 Then
-            PRISAREN_Execute = 20000 + Err.Number
+            PRISAREN_Execute = ERROR_VB_ERROR + Err.Number
             AddError(PRISAREN_Execute, Err.Description)
         Else
             Dim errText As String
             If PRISAREN_Execute < 100 Then
                 errText = mstrErrors(PRISAREN_Execute)
-                PRISAREN_Execute = 10000 + PRISAREN_Execute
+                PRISAREN_Execute = ERROR_PRISAREN_ERROR + PRISAREN_Execute
             Else
-                PRISAREN_Execute = 8
+                PRISAREN_Execute = ERROR_EXECUTE_UNKNOWN
                 errText = mstrErrors(PRISAREN_Execute)
-                PRISAREN_Execute = 10000 + PRISAREN_Execute
+                PRISAREN_Execute = ERROR_PRISAREN_ERROR + PRISAREN_Execute
             End If
             AddError(PRISAREN_Execute, errText)
         End If
@@ -1463,7 +1463,7 @@ ErrTrap:
         'Initialize the Error collection
         mcolALLErrors = New Collection
 
-        ErrNo = 18000
+        ErrNo = G_CONDENSER_ERR_BASE
 
         'calculate fin area
         mdblFA = mdblFinHeight * mdblFinLength / 144
@@ -1513,11 +1513,11 @@ ErrTrap:
                     ErrNo = 18012
                     ErrString = "Illegal Number of Rows Specified"
                     AddError(ErrNo, ErrString)
-                ElseIf mlngCondFlow = 0 And mlngRows > 3 Then
+                ElseIf mlngCondFlow = CC_CROSSFLOW And mlngRows > 3 Then
                     ErrNo = 18013
                     ErrString = "Rows must be <= 3 for CROSSFLOW Coils"
                     AddError(ErrNo, ErrString)
-                ElseIf mlngCondFlow = 1 And mlngRows < 3 Then
+                ElseIf mlngCondFlow = CC_COUNTERFLOW And mlngRows < 3 Then
                     ErrNo = 18014
                     ErrString = "Rows must be >= 3 for COUNTERFLOW Coils"
                     AddError(ErrNo, ErrString)
@@ -1728,7 +1728,7 @@ ErrTrap:
         mcolOutConnHG = New Collection
         mcolOutConnLL = New Collection
         mcolOutConnDL = New Collection
-        For i = 0 To 10
+        For i = 0 To MAXCOILS
             mcolOutConnHGList(i) = New Collection
             mcolOutConnLLList(i) = New Collection
             mcolOutConnDLList(i) = New Collection
@@ -1806,10 +1806,10 @@ ErrTrap:
         TargetLDB = mdblTargetLDB
 
         ' With no target capacity, the target becomes the sensible heat needed to lift the air to
-        ' TargetLDB: (TargetLDB - EDB) * SCFM * 4.5 * 0.243. For example, 2000 SCFM going from 70
+        ' TargetLDB: (TargetLDB - EDB) * SCFM * 4.5 * CPA. For example, 2000 SCFM going from 70
         ' to 100 gives 30 * 2000 * 1.0935 = 65,610.
         If RatedQ = 0 Then
-            RatedQ = (TargetLDB - mdblEDB) * (mdblSCFM * 4.5 * 0.243)
+            RatedQ = (TargetLDB - mdblEDB) * (mdblSCFM * 4.5 * CPA)
         End If
 
         'Set Same End Connection flag
@@ -1864,9 +1864,9 @@ ErrTrap:
 
             ' Determine valid flow direction
             'Cross Flow Conds. allowed for Up to 3 Rows.
-            COND_FLOW = 0    '1=Counter
+            COND_FLOW = CROSSFLOW
             ' Passes 1 and 2 rate as crossflow (0), and 3 rows and up rate as counterflow (1).
-            If Pass > 2 Then COND_FLOW = 1
+            If Pass > 2 Then COND_FLOW = COUNTERFLOW
 
             'set # circuits to zero...current FPI will not meet DT>=5,
             'go to next FPI
