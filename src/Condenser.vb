@@ -65,7 +65,7 @@ Module Condenser
         'Trv40           - Inlet vapor temperature, F
         'Wr              - Refrigerant mass flow, lb/hr
 
-        Dim DX As Integer, iPassz As Integer, iCK As Integer, iLoop As Integer, iConv As Integer
+        Dim DX As Integer, iSameEnd As Integer, iCK As Integer, iLoop As Integer, iConv As Integer
         Dim ITOT As Integer, ITOTcds As Integer, iOpt As Integer, MinScCirc As Integer
         Dim bSpecifyTubes As Boolean, bScSpecTubes As Boolean
         Dim GASMIX As String, strCR As String, strMsg As String, strKey As String
@@ -82,7 +82,7 @@ Module Condenser
         Dim A4T As Double, A4 As Double, VDOT3 As Double, LCirc As Double
         Dim DELR1 As Double, RELV2 As Double, DELR12 As Double, DELR0 As Double, DELR2 As Double
         Dim CPRB1 As Double, VDELA As Double, SUP As Double, A14 As Double, C7 As Double, VTOT As Double
-        Dim A5 As Double, F15 As Double, Eff3Outdoor As Double, FinEffs As Double, PSI12 As Double, PSI13 As Double
+        Dim A5 As Double, F15 As Double, Eff3Outdoor As Double, Rfin As Double, PSI12 As Double, PSI13 As Double
         Dim EEFCNDO As Double, PHI1 As Double, HOEFF As Double, D30 As Double
         Dim UOA1 As Double, NTU1 As Double, EFF1 As Double, Qd As Double, QdOld As Double, QcdsOld As Double
 
@@ -137,8 +137,8 @@ Module Condenser
         ' The handler is armed only after the -1 values are written. A runtime error below returns
         ' 20000 + Err.Number, with outputs holding whatever was set so far.
         On Error GoTo ErrorHandler
-        iPassz = 0
-        If bSameEnd Then iPassz = 1
+        iSameEnd = 0
+        If bSameEnd Then iSameEnd = 1
 
         'Select Case Counterflow or Crossflow code
         If CondType = CROSSFLOW Then
@@ -270,7 +270,7 @@ Module Condenser
 
             'Use Selection Module variables to determine the number
             'of available circuiting options with the coil.
-            Globals_Calcs.numCirOptions = Selection.ValidCircuitOptions(ITOTcds, Globals_Calcs.NcircArray, iPassz)
+            Globals_Calcs.numCirOptions = Selection.ValidCircuitOptions(ITOTcds, Globals_Calcs.NcircArray, iSameEnd)
             For iCK = 1 To Globals_Calcs.numCirOptions
                 If Ncirc = Globals_Calcs.NcircArray(iCK) Then
                     DX = 0
@@ -321,7 +321,7 @@ Module Condenser
         '------------------------------------------------------------------------------------
         C7 = 1 / PHCVS
         VTOT = A7 * Rows
-        Call FinCalcs.Calc_FinEff(Dot, dit, FH, ITOT, Yf, C7, Kf, DELR12 * VTOT, DELR1 * VTOT, Kt, A14, RELV2 * VTOT, CPRB1, A5, F15, Eff3Outdoor, FinEffs, PSI12, PSI13)
+        Call FinCalcs.Calc_FinEff(Dot, dit, FH, ITOT, Yf, C7, Kf, DELR12 * VTOT, DELR1 * VTOT, Kt, A14, RELV2 * VTOT, CPRB1, A5, F15, Eff3Outdoor, Rfin, PSI12, PSI13)
 
         EEFCNDO = F15
         ' Only the fin share of the area is derated by fin efficiency.
@@ -549,7 +549,7 @@ Module Condenser
                 ' This is the integer part of the all-liquid velocity over 6. Because Ncsc must
                 ' exceed it, the per-circuit liquid velocity is always below 6 ft/s.
                 MinScCirc = CInt(Int(576 / (3600 * PI) / (RhoLiq20 * dit ^ 2) * Wr / MAX_SC_TV))
-                Globals_Calcs.numCirOptions = Selection.ValidCircuitOptions(Ntsc, Globals_Calcs.NcircArray, iPassz)
+                Globals_Calcs.numCirOptions = Selection.ValidCircuitOptions(Ntsc, Globals_Calcs.NcircArray, iSameEnd)
             End If
             ' 9999 forces entry. Options are tried from the last index down, and the first with a
             ' subcooler drop of 12 psi or less ends the search. If none qualifies, the results of

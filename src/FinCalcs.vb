@@ -213,7 +213,7 @@ Module FinCalcs
         ' Returns True when only one match was found, and HtAPDRecord2 then stays empty.
         Return rec1set
 whoa:
-        Debug.Print(VB6.TabLayout("Error in RateCondenser()", Err.Number & Err.Description))
+        Debug.Print(VB6.TabLayout("Error in SetFinSurface()", Err.Number & Err.Description))
         FileClose(1)
         ' On any error the file is closed and enuf is returned, which is False unless a complete
         ' match was already found.

@@ -260,16 +260,14 @@ Conductivity_Err:
         'ARGUEMENT LIST: nTFahr = Saturated Temperature in F
         'ASSUMPTION:
         '1. Refprop FLSHTP function setup
-        Dim dD, dDl, dP, dTemp As Double
+        Dim dD, dDv, dP, dTemp As Double
         Dim dConductivity, dViscosity As Double
         Dim lKq As Integer
         Dim sProcName As String
         sProcName = "LiquidViscosity"
         lKq = 1
         dTemp = (((nTFahr - 32) * 5) / 9) + 273.15
-        ' dD takes the liquid density. The variable named dDl sits in the vapor slot and is not
-        ' read.
-        SATTdll(dTemp, grefdX(0), lKq, dP, dD, dDl, gdXLiq(0), gdXVap(0), mlErr, msErr.Value, 255)
+        SATTdll(dTemp, grefdX(0), lKq, dP, dD, dDv, gdXLiq(0), gdXVap(0), mlErr, msErr.Value, 255)
         If mlErr <> 0 Then
             GoTo Viscosity_Err
         End If

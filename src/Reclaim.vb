@@ -62,11 +62,11 @@ Module Reclaim
 
         Dim Effect As Double
         Dim SurfEff As Double
-        Dim FinOut2 As Double
+        Dim EtaTotal As Double
         Dim Aetotal As Double
-        Dim Rair As Double
+        Dim HtcAir As Double
         Dim Aefr As Double
-        Dim RairEff As Double
+        Dim HtcAirEff As Double
         Dim FaceRowArea As Double
         Dim FricFactor As Double
         Dim Href As Double
@@ -97,16 +97,16 @@ Module Reclaim
         Dim Qdso As Double
         Dim iConv As Integer
         Dim Qmaxdso As Double
-        Dim FinOut1 As Double
-        Dim FinOut3 As Double
-        Dim FinOut4 As Double
-        Dim FinOut5 As Double
-        Dim Uair As Double
+        Dim Radx As Double
+        Dim Rfin As Double
+        Dim Rtube As Double
+        Dim Rm As Double
+        Dim RairEff As Double
         Dim Re As Double
         Dim vapDenv1 As Double
         Dim denVap As Double
         Dim denVapConn As Double
-        Dim HTCxi As Double
+        Dim Rxi As Double
         Dim iSameEnd As Integer = 0
         If (bSameEnd) Then
             iSameEnd = 1
@@ -207,19 +207,19 @@ Module Reclaim
                     FinRatio = AreaFin / AreaOut
                     AreaIn = PI * dit / Sf
                     AreaRatio = AreaOut / AreaIn
-                    Rair = 1.0# / FinCalcs.CalcHT(TubeOD, finSur, fpi, Rows, FaceVel)
+                    HtcAir = 1.0# / FinCalcs.CalcHT(TubeOD, finSur, fpi, Rows, FaceVel)
                     PctDepth = 0.0#
                     CoilDepth = Rows * Sr * (1.0# + PctDepth / 100.0#)
-                    HTCxi = 1.0# / Rair
+                    Rxi = 1.0# / HtcAir
                     FaceRowArea = Aetotal * Rows
-                    FinCalcs.Calc_FinEff(Dot, dit, FH, NumTubes, Yf, HTCxi, Kf, AreaOut * FaceRowArea, AreaFin * FaceRowArea, Kt, CoilDepth, AreaPrime * FaceRowArea, AreaRatio, FinOut1, effFin, FinOut2, FinOut3, FinOut4, FinOut5)
+                    FinCalcs.Calc_FinEff(Dot, dit, FH, NumTubes, Yf, Rxi, Kf, AreaOut * FaceRowArea, AreaFin * FaceRowArea, Kt, CoilDepth, AreaPrime * FaceRowArea, AreaRatio, Radx, effFin, EtaTotal, Rfin, Rtube, Rm)
                     effFinUsed = effFin
                     SurfEff = 1.0# - FinRatio * (1.0# - effFinUsed)
-                    RairEff = SurfEff * Rair
-                    Uair = 1.0# / RairEff
-                    ' HTCxi is reused here. Above, it was the air coefficient passed to
+                    HtcAirEff = SurfEff * HtcAir
+                    RairEff = 1.0# / HtcAirEff
+                    ' Rxi is reused here. Above, it was the air-side resistance passed to
                     ' Calc_FinEff. From here on it is the tube-wall term in Uoxi.
-                    HTCxi = AreaRatio * Dot / (24.0# * Kt) * Math.Log(Dot / dit)
+                    Rxi = AreaRatio * Dot / (24.0# * Kt) * Math.Log(Dot / dit)
                     WrCirc = Wr / Ncirc
                     Gref = 144.0# * WrCirc / (PI / 4 * dit ^ 2)
                     Tcond2 = Tcond
@@ -250,7 +250,7 @@ Module Reclaim
                             ' Trv40 must exceed Tcond.
                             CapRatio = 1.0935 * FaceVel * Aefr / (Wr * (HvapIn - HvapSat) / (Trv40 - Tcond))
                         Else
-                            ResRatio = (Uair + HTCxi) / (AreaRatio / Href)
+                            ResRatio = (RairEff + Rxi) / (AreaRatio / Href)
                             ' TrMin is the refrigerant temperature at which (Ta1 + ResRatio x Tr)
                             ' / (1 + ResRatio) equals Tcond + 5. Tcond 100, Ta1 70 and ResRatio 2
                             ' give (105 x 3 - 70) / 2 = 122.5.
@@ -260,7 +260,7 @@ Module Reclaim
                             Qmaxdso = Wr * CpVap * (Trv40 - TrMin)
                             CapRatio = 1.0935 * FaceVel * Aefr / (Wr * CpVap)
                         End If
-                        Uoxi = AreaOut / (Uair + HTCxi + OFF + AreaRatio * (1.0# / Href + IFF))
+                        Uoxi = AreaOut / (RairEff + Rxi + OFF + AreaRatio * (1.0# / Href + IFF))
                         ITD = Trv40 - Ta1
                         NTU = Uoxi * Rows / (1.0935 * FaceVel)
                         Effect = (1.0# - E ^ (-CapRatio * (1.0# - E ^ (-NTU)))) / CapRatio

@@ -1034,7 +1034,7 @@ Public Class clsCondenser
 
     Private Function GetValidCircuits() As Collection
         Dim ColValidCircuits As New Collection
-        Dim CheckForNeed As Boolean
+        Dim bSurfaceFound As Boolean
         Dim sameEnd As Integer
 
         ' SCFM and face velocity are recomputed here because property reads can reach this method
@@ -1049,10 +1049,10 @@ Public Class clsCondenser
         mdblVf = mdblSCFM / mdblFA
 
         'Get geometry items from the fin-tube data
-        CheckForNeed = FinCalcs.SetFinSurface(mlngTubeOD, mstrFIN_TYPE, mlngRows, mdblVf)
+        bSurfaceFound = FinCalcs.SetFinSurface(mlngTubeOD, mstrFIN_TYPE, mlngRows, mdblVf)
         ' When no fin surface matches, geometry and tube counts are zeroed and the circuit list
         ' stays empty.
-        If CheckForNeed Then
+        If bSurfaceFound Then
             mdblSf = FinCalcs.HtAPDRecord1.coil_sface
             mdblDot = FinCalcs.HtAPDRecord1.coil_dot
             mdblDit = mdblDot - 2 * mdblTubeThickness
@@ -1755,13 +1755,13 @@ ErrTrap:
         Dim RatedQ As Double
         Dim q As Double
         Dim qmax As Double
-        Dim row As Integer
-        Dim rows As Integer
-        Dim ValidNcircSaved As Integer
+        Dim fpi As Integer
+        Dim totalTubes As Integer
+        Dim sameEnd As Integer
         Dim ValidNcirc As Integer
         Dim Ncirc As Integer
         Dim BestNcirc As Integer
-        Dim Pass As Integer
+        Dim rows As Integer
         Dim ValidCoil As Boolean
         Dim COND_FLOW As Integer
         Dim DelPrCoil As Double
@@ -1781,7 +1781,7 @@ ErrTrap:
         Dim Ncsc As Double
         Dim Qcoil As Double
         Dim Qcds As Double
-        Dim Circuits As Integer
+        Dim retVal As Integer
         Dim APDR As Double
         Dim RTLDS As Double
 
@@ -1814,10 +1814,9 @@ ErrTrap:
 
         'Set Same End Connection flag
         If mblnSameEndConn = True Then
-            ' ValidCircuitOptions takes the same-end flag as 1 or 0.
-            ValidNcircSaved = 1
+            sameEnd = 1
         Else
-            ValidNcircSaved = 0
+            sameEnd = 0
         End If
         '
         'Initialize...set variables to 0
@@ -1847,30 +1846,27 @@ ErrTrap:
         SaveOutputs(1)
 
         q = 0
-        Pass = 0
+        rows = 0
 
-        ' Pass is the row count, from 1 to 6. The loop ends as soon as a coil at some row count
-        ' meets RatedQ, so fewer rows win over more rows.
-        Do While q < RatedQ And Pass < 6
-            ' row holds the fins per inch passed to the rating, starting at 14 and stepped down
-            ' toward 6.
-            row = 14
+        ' rows runs from 1 to 6. The loop ends as soon as a coil at some row count meets RatedQ,
+        ' so fewer rows win over more rows.
+        Do While q < RatedQ And rows < 6
+            ' The fins per inch start at 14 and step down toward 6.
+            fpi = 14
             ValidCoil = False
-            Pass = Pass + 1
-            ' rows holds the total tube count for Pass rows, not a row count. For example Pass 2
-            ' with a 24 in fin height and 1.5 in tube spacing gives 32 tubes. The Integer
-            ' assignment rounds rather than truncates.
-            rows = Pass * mdblFinHeight / mdblSf
+            rows = rows + 1
+            ' For example 2 rows with a 24 in fin height and 1.5 in tube spacing give 32 tubes.
+            ' The Integer assignment rounds rather than truncates.
+            totalTubes = rows * mdblFinHeight / mdblSf
 
             ' Determine valid flow direction
             'Cross Flow Conds. allowed for Up to 3 Rows.
             COND_FLOW = CROSSFLOW
-            ' Passes 1 and 2 rate as crossflow (0), and 3 rows and up rate as counterflow (1).
-            If Pass > 2 Then COND_FLOW = COUNTERFLOW
+            ' 1 and 2 rows rate as crossflow, and 3 rows and up rate as counterflow.
+            If rows > 2 Then COND_FLOW = COUNTERFLOW
 
-            'set # circuits to zero...current FPI will not meet DT>=5,
-            'go to next FPI
-            Circuits = 0
+            ' No rating has failed yet, so the next pass steps FPI down.
+            retVal = 0
             'set Qtheir accum. to 0
             qmax = 0
             ValidNcirc = 0
@@ -1884,7 +1880,7 @@ ErrTrap:
 
                 BestNcirc = 0
                 'Get Valid Circuit Options..need to do a CALL to get new circuit option.....
-                numCirOptions = ValidCircuitOptions(rows, NcircArray, ValidNcircSaved)
+                numCirOptions = ValidCircuitOptions(totalTubes, NcircArray, sameEnd)
                 If numCirOptions > 0 Then
 
                     For i = 1 To numCirOptions
@@ -1899,12 +1895,12 @@ ErrTrap:
                             ' sweep whose last rating was not BestNcirc it is rated at the same FPI.
                             Ncirc = ValidNcirc
                             'no need to reject fpi 14
-                            If Circuits = 0 Then row = row - 1
+                            If retVal = 0 Then fpi = fpi - 1
                         End If
 
-                        ' RateCondenser's return value is kept in Circuits, where 0 means the
-                        ' rating succeeded. The next pass uses it to decide whether to lower FPI.
-                        Circuits = Condenser.RateCondenser(COND_FLOW, mlngTubeOD, mstrFIN_TYPE, row, Pass, mdblFinHeight, _
+                        ' 0 means the rating succeeded. The next pass uses it to decide whether to
+                        ' lower FPI.
+                        retVal = Condenser.RateCondenser(COND_FLOW, mlngTubeOD, mstrFIN_TYPE, fpi, rows, mdblFinHeight, _
                                             mdblFinLength, Ncirc, mlngTubes, mlngDropT, mblnSameEndConn, mdblFFInside, mdblFFOutside, mdblSr, _
                                             mdblSf, mdblDot, mdblDit, mdblRBE, mdblTubeConductivity, mdblFinThickness, _
                                             mdblFinConductivity, mdblSCFM, mdblEDB, mlngRef, mdblVaporTemp, mdblCondTemp, _
@@ -1915,14 +1911,14 @@ ErrTrap:
 
                         ' Each successful rating overwrites the class fields. SaveOutputs later
                         ' copies whatever these fields hold when it runs.
-                        If Circuits = 0 Then
+                        If retVal = 0 Then
                             'One coil has successful rating at this row/fpi/Circuits combination... Save results!
                             'save row, fpi, ncirc, ldb, qcoil, apd, delprcd, trq20, 
                             'glide, ntsc, qsub, ncsc, delprsc, trq10, prq20, prq10, 
                             'delprcoil for this row-fpi-ncirc combo...save. Also Wr,
                             'Connection size and ssc data...
-                            mlngRows = Pass            ' row #.....
-                            mlngFPI = row              'Current FPI
+                            mlngRows = rows            ' row #.....
+                            mlngFPI = fpi              'Current FPI
                             mlngCircuits = Ncirc       ' # circuits
                             mdblLDB = LDB              'Lower Dry Bulb Temp 
                             mdblQcoil = Qcoil          'Compressor Q or Wkw
@@ -1954,7 +1950,7 @@ ErrTrap:
                             End If
                         End If
                         System.Diagnostics.Debug.Print(VB6.TabLayout("RateCondenser -            CondType;Rows;fpi;ncirc,ldb;qcoil = " &
-                                                      COND_FLOW & " " & Pass & " " & row & " " & Ncirc,
+                                                      COND_FLOW & " " & rows & " " & fpi & " " & Ncirc,
                                                       Bessel.RFormat(LDB, 8, 2) & Bessel.RFormat(Qcoil, 8, 0)))  'check ncirc
                         ' Once a circuit count is fixed, only one rating is made per pass, and its
                         ' capacity is taken as qmax whether or not that rating succeeded. A failed
@@ -1962,12 +1958,12 @@ ErrTrap:
                         If ValidNcirc <> 0 Then
                             qmax = Qcoil
                             BestNcirc = Ncirc
-                            If Circuits <> 0 Then ValidCoil = True
+                            If retVal <> 0 Then ValidCoil = True
                             Exit For
                         End If
                     Next
                     System.Diagnostics.Debug.Print(VB6.TabLayout("RateCondenser -    CondType;Rows;fpi;ncirc,ldb;qcoil         = " &
-                                                               COND_FLOW & " " & Pass & " " & row & " " & Ncirc,
+                                                               COND_FLOW & " " & rows & " " & fpi & " " & Ncirc,
                                                                Bessel.RFormat(LDB, 8, 2) & Bessel.RFormat(Qcoil, 8, 0)))
                     ValidNcirc = BestNcirc
                     ' When no circuit count rated at all, -1 moves on to the next row count.
@@ -1978,14 +1974,14 @@ ErrTrap:
                     ' The fields and connection lists hold the last coil rated. When that is not
                     ' BestNcirc, BestNcirc is rated again at this FPI before anything is saved.
                     If ValidNcirc > 0 And Ncirc <> ValidNcirc Then
-                        Circuits = -1
+                        retVal = -1
                         Continue Do
                     End If
 
                     ' A coil short of RatedQ is kept in slot 2 as the fallback, but only if its
                     ' capacity beats what slot 2 already holds.
                     If qmax < RatedQ Then
-                        If Circuits = 0 Then
+                        If retVal = 0 Then
                             ' Slot 1 always exists from the placeholder saved before the loop, so
                             ' a count above 1 means slot 2 has already been filled.
                             If Not mcolOutQcoil.Count > 1 Then
@@ -2035,7 +2031,7 @@ ErrTrap:
                     End If
                     ' FPI 6 is the lowest tried. Reaching it ends the search at this row count
                     ' even if the target is still met.
-                    If row = 6 Then
+                    If fpi = 6 Then
                         ValidCoil = True
                     End If
 
@@ -2046,7 +2042,7 @@ ErrTrap:
                     ValidCoil = True
                 End If
             Loop
-            System.Diagnostics.Debug.Print(VB6.TabLayout("RateCondenser - CondType;Rows;fpi;ncirc,ldb;qcoil" & COND_FLOW & " " & Pass & " " & row & " " & Ncirc, Bessel.RFormat(LDB, 8, 2) & Bessel.RFormat(Qcoil, 8, 0)))
+            System.Diagnostics.Debug.Print(VB6.TabLayout("RateCondenser - CondType;Rows;fpi;ncirc,ldb;qcoil" & COND_FLOW & " " & rows & " " & fpi & " " & Ncirc, Bessel.RFormat(LDB, 8, 2) & Bessel.RFormat(Qcoil, 8, 0)))
         Loop
         Return 0
 ' Any runtime error during selection returns 1, which Execute then reports through its own error
