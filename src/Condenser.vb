@@ -239,7 +239,6 @@ Module Condenser
         ' TU10 takes the place of the refrigerant-side coefficient in the first estimate UOA1,
         ' before any refrigerant flow is known.
         TU10 = 350
-        PHCVS = 13
         PHCVS = 1 / FinCalcs.CalcHT(TubeOD, finSur, fpi, Rows, VDOT5)
         ' ITOT is the total tubes per coil
         x14 = FH / Sf
@@ -657,23 +656,15 @@ Module Condenser
         dblcolConnLLDelT.Add(0.0, strKey)
         dblcolConnDLDelT.Add(0.0, strKey)
         If ConnTube <> "" Then
-            If bScSpecTubes Then
-                RhoConn = NistRefrigerants.NISTLiquidDensity(Trq10)
-                MuConn = NistRefrigerants.NISTLiquidViscosity(Trq10)
-            Else
-                RhoConn = NistRefrigerants.NISTLiquidDensity(Trq10)
-                MuConn = NistRefrigerants.NISTLiquidViscosity(Trq10)
-            End If
+            RhoConn = NistRefrigerants.NISTLiquidDensity(Trq10)
+            MuConn = NistRefrigerants.NISTLiquidViscosity(Trq10)
             ' The ConnSize result is not used; only the filled collections matter.
-            If Connection.ConnSize(strcolConnLLList, dblcolConnLLFPM, dblcolConnLLDelT, ConnTube, Wr, PHASE_LIQUID, Trq10, Prq10, RhoConn, MuConn, MAX_CONN_LL_FPM, MAX_CONN_LL_DT, 0.0) Then
-            End If
+            Connection.ConnSize(strcolConnLLList, dblcolConnLLFPM, dblcolConnLLDelT, ConnTube, Wr, PHASE_LIQUID, Trq10, Prq10, RhoConn, MuConn, MAX_CONN_LL_FPM, MAX_CONN_LL_DT, 0.0)
             If bScSpecTubes Then
                 ' The line between condenser and subcooler is sized at the condensing-zone outlet.
-                If Connection.ConnSize(strcolConnDLList, dblcolConnDLFPM, dblcolConnDLDelT, ConnTube, Wr, PHASE_LIQUID, Trq20, Prq20, RhoLiq20, MuLiq20, MAX_CONN_DL_FPM, 9999.0, 0.0) Then
-                End If
+                Connection.ConnSize(strcolConnDLList, dblcolConnDLFPM, dblcolConnDLDelT, ConnTube, Wr, PHASE_LIQUID, Trq20, Prq20, RhoLiq20, MuLiq20, MAX_CONN_DL_FPM, 9999.0, 0.0)
             End If
-            If Connection.ConnSize(strcolConnHGList, dblcolConnHGFPM, dblcolConnHGDelT, ConnTube, Wr, PHASE_VAPOR, Trv40, Psat, RhoIn, MuIn, MAX_CONN_HG_FPM, MAX_CONN_HG_DT, MIN_CONN_HG_FPM) Then
-            End If
+            Connection.ConnSize(strcolConnHGList, dblcolConnHGFPM, dblcolConnHGDelT, ConnTube, Wr, PHASE_VAPOR, Trv40, Psat, RhoIn, MuIn, MAX_CONN_HG_FPM, MAX_CONN_HG_DT, MIN_CONN_HG_FPM)
         End If
         DelPrCoil = DelPrcds + DelPrsc
         RateCondenser = DX

@@ -157,7 +157,6 @@ Module FinCalcs
 
         Dim TempRecord1 As HeatTr_APD_record
         Dim TempRecord2 As HeatTr_APD_record
-        Dim intFileNum As Integer
         Dim strPath As String
         Dim rec1set As Boolean
         Dim enuf As Boolean
@@ -188,8 +187,7 @@ Module FinCalcs
                             ' needs no interpolation partner, so the search stops here.
                             If TempRecord1.ht_fpi <= 0 And TempRecord1.apd_fpi <= 0 Then
                                 enuf = True
-                                intFileNum = 1
-                                FileClose(intFileNum)
+                                FileClose(1)
                                 Return enuf
                             End If
                         Else
@@ -198,8 +196,7 @@ Module FinCalcs
                             ' divides by zero.
                             HtAPDRecord2 = TempRecord1
                             enuf = True
-                            intFileNum = 1
-                            FileClose(intFileNum)
+                            FileClose(1)
                             Return enuf
                         End If
                         rec1set = True
@@ -224,7 +221,6 @@ whoa:
         On Error GoTo whoa
 
         Dim TempRecord As FinTube_Record
-        Dim intFileNum As Integer
 
         TempRecord.TubeOD = 0
         TempRecord.Thickness = 0
@@ -238,7 +234,6 @@ whoa:
         strPath = strPath & "\"
 
         FileOpen(1, strPath & FINTUBE_FILENAME, OpenMode.Binary, OpenAccess.Read, OpenShare.Default, Len(TempRecord))
-        intFileNum = 0
 
         Dim RecNum As Integer
         RecNum = 0
@@ -258,9 +253,8 @@ whoa:
         Return RecNum
 whoa:
         Debug.Print(VB6.TabLayout("Error in ReadFinsTubes()", Err.Number & Err.Description))
-        intFileNum = 0
         FileClose(1)
-        Return intFileNum
+        Return 0
     End Function
 
     Public Function CalcAPD(ByRef TubeOD As Integer, ByRef finSur As String, ByRef fpi As Integer, ByRef Rows As Integer, ByRef theFaceVelocity As Double) As Double
@@ -273,13 +267,11 @@ whoa:
         Dim fpi1 As Integer
         Dim fpi2 As Integer
         Dim finVelocity As Double
-        Dim SetTheFinSurface As Boolean
 
         ' Passing 0 as face velocity makes every max_FV check pass, so pressure drop ignores the
         ' table's velocity limit. The rows limit still applies.
         finVelocity = 0
-        SetTheFinSurface = SetFinSurface(TubeOD, finSur, Rows, finVelocity)
-        If SetTheFinSurface = True Then
+        If SetFinSurface(TubeOD, finSur, Rows, finVelocity) Then
             res1 = CalcResistance(theFaceVelocity, fpi, HtAPDRecord1.apd_dry_coef1, HtAPDRecord1.apd_dry_coef2, _
             HtAPDRecord1.apd_dry_coef3, HtAPDRecord1.apd_dry_coef4)
             res1 = res1 * HtAPDRecord1.apd_dry_factor
@@ -313,12 +305,10 @@ whoa:
         Dim res2 As Double
         Dim fpi1 As Integer
         Dim fpi2 As Integer
-        Dim SetTheFinSurface As Boolean
 
         ' Unlike CalcAPD, the real face velocity is passed here, so records whose max_FV it
         ' exceeds are skipped. Only the dry coefficients are used.
-        SetTheFinSurface = SetFinSurface(TubeOD, finSur, Rows, theFaceVelocity)
-        If SetTheFinSurface = True Then
+        If SetFinSurface(TubeOD, finSur, Rows, theFaceVelocity) Then
             res1 = CalcResistance(theFaceVelocity, fpi, HtAPDRecord1.ht_dry_coef1, HtAPDRecord1.ht_dry_coef2, _
             HtAPDRecord1.ht_dry_coef3, HtAPDRecord1.ht_dry_coef4)
             res1 = res1 * HtAPDRecord1.ht_dry_factor

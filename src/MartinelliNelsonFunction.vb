@@ -24,14 +24,10 @@ Module MartinelliNelsonFunction
         If MN_X(1) = 0.0# Then Call MN_Initialize()
 
         ' Interpolate the table at the given point
-        Dim MN_ans As Double
         ' An out-of-range point comes back as -999 and is passed on unchanged, so callers must
         ' test for it before using the result.
-        MN_ans = X2D_LINT_VB(MN_X, MN_Y, MartinelliNelsonXY, _
+        MartinelliNelson = X2D_LINT_VB(MN_X, MN_Y, MartinelliNelsonXY, _
                 theX, theY)
-
-        ' Make answer the return value
-        MartinelliNelson = MN_ans
 
     End Function
 

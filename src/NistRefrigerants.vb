@@ -387,7 +387,7 @@ Density_Err:
         'ASSUMPTION:
         '1. Refprop FLSHTP function setup
         Dim D, dDv, dTemp, P, e, h, s, dcv, dcP, dw, dhjt As Double
-        Dim dConversion, cP As Double
+        Dim dConversion As Double
         Dim lKq As Integer
         Dim sProcName As String
         sProcName = "LiquidEnthalpy"
@@ -402,10 +402,9 @@ Density_Err:
         ' Per-mole enthalpy becomes Btu per lbm by dividing by molar mass and 0.0022046. For MW
         ' 100 the factor is 0.0043003, so 20000 J/mol gives 86.0 Btu/lbm. The same factor serves
         ' all enthalpy and specific heat results.
-        dConversion = 0.0009480470231323474 / grefdWorkingFluidMW / 0.0022046
-        cP = h
+        dConversion = 1 / 1054.8 / grefdWorkingFluidMW / 0.0022046
         'Converts to Btu/lb
-        NISTLiquidEnthalpy = cP * dConversion
+        NISTLiquidEnthalpy = h * dConversion
         Exit Function
 Enthalpy_Err:
         If mlErr <> 0 Then
@@ -421,7 +420,7 @@ Enthalpy_Err:
         'ASSUMPTION:
         '1. Refprop FLSHTP function setup
         Dim D, dDl, dTemp, P, e, h, s, dcv, dcP, dw, dhjt As Double
-        Dim dConversion, cP As Double
+        Dim dConversion As Double
         Dim lKq As Integer
         Dim sProcName As String
         sProcName = "VaporEnthalpy"
@@ -435,10 +434,9 @@ Enthalpy_Err:
             GoTo Enthalpy_Err
         End If
         THERMdll(dTemp, D, grefdX(0), P, e, h, s, dcv, dcP, dw, dhjt)
-        dConversion = 0.0009480470231323474 / grefdWorkingFluidMW / 0.0022046
-        cP = h
+        dConversion = 1 / 1054.8 / grefdWorkingFluidMW / 0.0022046
         'Converts to Btu/lb
-        NISTVaporEnthalpy = cP * dConversion
+        NISTVaporEnthalpy = h * dConversion
         Exit Function
 Enthalpy_Err:
         If mlErr <> 0 Then
@@ -476,7 +474,7 @@ Enthalpy_Err:
         ' THERM2dll gives cp at the density SATTdll already returned, so a single saturation call
         ' is enough.
         THERM2dll(dTemp, dD, grefdX(0), dP, dE, dH, dS, dCV, dcp, dw, dZ, dhjt, dAH, dG, dXkappa, dBeta, ddPdD, ddD2PdD2, ddPdT, ddDdT, ddDdP, dSpare1, dSpare2, dSpare3, dSpare4)
-        dConversion = (0.0009480470231323474 / grefdWorkingFluidMW / 0.0022046)
+        dConversion = (1 / 1054.8 / grefdWorkingFluidMW / 0.0022046)
         'Convert to Btu/Lbm-F
         NISTLiquidSpecificHeat = dcp * dConversion * 5 / 9
         Exit Function
@@ -512,7 +510,7 @@ SpecificHeat_Err:
             GoTo SpecificHeat_Err
         End If
         THERM2dll(dTemp, dD, grefdX(0), dP, dE, dH, dS, dCV, dcp, dw, dZ, dhjt, dAH, dG, dXkappa, dBeta, ddPdD, ddD2PdD2, ddPdT, ddDdT, ddDdP, dSpare1, dSpare2, dSpare3, dSpare4)
-        dConversion = (0.0009480470231323474 / grefdWorkingFluidMW / 0.0022046)
+        dConversion = (1 / 1054.8 / grefdWorkingFluidMW / 0.0022046)
         'Convert to Btu/Lbm-F
         NISTVaporSpecificHeat = dcp * dConversion * 5 / 9
         Exit Function
@@ -660,7 +658,7 @@ SatTemp_Err:
         If mlErr <> 0 Then
             GoTo Enthalpy_Err
         End If
-        dConversion = 0.0009480470231323474 / grefdWorkingFluidMW / 0.0022046
+        dConversion = 1 / 1054.8 / grefdWorkingFluidMW / 0.0022046
         NISTSuperheatedEnthalpy = (dEnthalpy * dConversion)
         Exit Function
 Enthalpy_Err:
@@ -765,7 +763,7 @@ Viscosity_Err:
         If mlErr <> 0 Then
             GoTo SpecificHeat_Err
         End If
-        dConversion = (0.0009480470231323474 / grefdWorkingFluidMW / 0.0022046)
+        dConversion = (1 / 1054.8 / grefdWorkingFluidMW / 0.0022046)
         'Convert to Btu/Lbm-F
         NISTSuperheatedSpecificHeat = dcp * dConversion * 5 / 9
         Exit Function

@@ -88,10 +88,8 @@ Module Reclaim
         Dim tpfMax As Double
         Dim NTU As Double
         Dim PctDepth As Double
-        Dim DelPrTotal As Double
         Dim DPperFt As Double
         Dim effFin As Double
-        Dim effFinUsed As Double
         Dim PS As Double
         Dim Pr As Double
         Dim Qdso As Double
@@ -114,7 +112,6 @@ Module Reclaim
 
         Dim RefSub As String
         Dim TrAvg As Double
-        Dim Tcond2 As Double
         Dim TrOut As Double
         Dim Trvavg As Double
         Dim dConv1 As Double
@@ -213,8 +210,7 @@ Module Reclaim
                     Rxi = 1.0# / HtcAir
                     FaceRowArea = Aetotal * Rows
                     FinCalcs.Calc_FinEff(Dot, dit, FH, NumTubes, Yf, Rxi, Kf, AreaOut * FaceRowArea, AreaFin * FaceRowArea, Kt, CoilDepth, AreaPrime * FaceRowArea, AreaRatio, Radx, effFin, EtaTotal, Rfin, Rtube, Rm)
-                    effFinUsed = effFin
-                    SurfEff = 1.0# - FinRatio * (1.0# - effFinUsed)
+                    SurfEff = 1.0# - FinRatio * (1.0# - effFin)
                     HtcAirEff = SurfEff * HtcAir
                     RairEff = 1.0# / HtcAirEff
                     ' Rxi is reused here. Above, it was the air-side resistance passed to
@@ -222,10 +218,8 @@ Module Reclaim
                     Rxi = AreaRatio * Dot / (24.0# * Kt) * Math.Log(Dot / dit)
                     WrCirc = Wr / Ncirc
                     Gref = 144.0# * WrCirc / (PI / 4 * dit ^ 2)
-                    Tcond2 = Tcond
-                    Trvavg = Trv40
                     PS = NISTVaporSatPressure(Tcond)
-                    Trvavg = (Trv40 + Tcond2) / 2.0#
+                    Trvavg = (Trv40 + Tcond) / 2.0#
                     Trv3xi = 1.0#
                     iConv = 1
                     ' Trv3xi starts at 1 to force a pass, and the loop ends once Trv3xi is within
@@ -244,7 +238,7 @@ Module Reclaim
                         Href = 0.023 * ZZZ * KVap / (dit / 12.0#) * Pr ^ 0.4 * Re ^ 0.8
                         If bReheatCoil Then
                             HvapIn = NISTSuperheatedEnthalpy(Trv40, PS)
-                            HvapSat = NISTVaporEnthalpy(Tcond2)
+                            HvapSat = NISTVaporEnthalpy(Tcond)
                             Qmaxdso = Wr * (HvapIn - HvapSat)
                             ' The vapor heat capacity is the enthalpy drop over Trv40 - Tcond, so
                             ' Trv40 must exceed Tcond.
@@ -315,14 +309,12 @@ Module Reclaim
             ' average.
             denVapConn = NISTSuperheatedDensity(Trv40, PS)
             visVapConn = NISTSuperheatedViscosity(Trv40, PS)
-            If Connection.ConnSize(strcolConnHGList, dblcolConnHGFPM, dblcolConnHGDelT, ConnTube, Wr, PHASE_VAPOR, Trv40, PS, denVapConn, visVapConn, MAX_CONN_HG_FPM, MAX_CONN_HG_DT, MIN_CONN_HG_FPM) Then
-            End If
+            Connection.ConnSize(strcolConnHGList, dblcolConnHGFPM, dblcolConnHGDelT, ConnTube, Wr, PHASE_VAPOR, Trv40, PS, denVapConn, visVapConn, MAX_CONN_HG_FPM, MAX_CONN_HG_DT, MIN_CONN_HG_FPM)
         End If
 
         Qcoil = Qdso
         ' DPperFt comes from the last convergence pass at the chosen fpi.
-        DelPrTotal = DPperFt * CircLength
-        DelPrcds = DelPrTotal
+        DelPrcds = DPperFt * CircLength
         APD = FinCalcs.CalcAPD(TubeOD, finSur, fpi, Rows, FaceVel)
         LDB = Ta1 + Qdso / (CFM * 4.5 * CPA)
         RTLDS = TrOut

@@ -1264,9 +1264,7 @@ Public Class clsCondenser
                         mdblRTLDS = 0
                         mdblQcds = Qcds
                         mdblPrq10 = PRq10
-                        mdblTrq10 = TR10
                         mdblPrq20 = PRq20
-                        mdblDelPrsc = DelPrsc
                         mdblDelPrCoil = DelPrCoil
                         ' Key "0" of each connection list is the size reported for the coil. The
                         ' whole lists go into output slot 1, together with SaveOutputs(1).
@@ -1303,9 +1301,7 @@ Public Class clsCondenser
                         mdblWr = 0
                         mdblRTLDS = 0
                         mdblPrq10 = 0
-                        mdblTrq10 = 0
                         mdblPrq20 = 0
-                        mdblDelPrsc = 0
                         mdblDelPrCoil = 0
                         mstrLLConnSize = ""
                         mstrDLConnSize = ""
@@ -1721,8 +1717,6 @@ ErrTrap:
         mcolOutTrq20 = New Collection
         mcolOutGLIDEi = New Collection
         mcolOutQsub = New Collection
-        mcolOutDelPrsc = New Collection
-        mcolOutTrq10 = New Collection
         mcolOutWr = New Collection
         mcolOutRTLDS = New Collection
         mcolOutConnHG = New Collection
@@ -1935,9 +1929,7 @@ ErrTrap:
                             mdblWr = Wr                'Determine Refrigerant Flow
                             mdblRTLDS = RTLDS
                             mdblPrq10 = PRq10          '10% Cooling Press. Drop
-                            mdblTrq10 = TR10           '10% Cooling Line Temp Rise
                             mdblPrq20 = PRq20          '20% Cooling Press Drop
-                            mdblDelPrsc = DelPrsc      'Liquid Line Press Drop
                             mdblDelPrCoil = DelPrCoil  'Condensing Coil Press Drop
                             mstrHGConnSize = ColConnHG.Item("0")
                             mstrLLConnSize = ColConnLL.Item("0")
