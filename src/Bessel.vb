@@ -8,16 +8,14 @@ Module Bessel
         'var_x = value to be evaluated I(ive)
         'var_n = order I
 
-        Dim i, nend As Short
-        Dim rk, ra, x, n, rsum, t0, t, tol As Double
+        Dim i As Short
+        Dim rk, ra, x, t0, t, tol As Double
         i = 1
         rk = 1.0# : tol = 0.000001
         ra = 1.0#
         t0 = 0.0#
         t = 0.0#
         x = 0.0#
-        n = 0.0#
-        rsum = 0
 
 
         'check for error cases
@@ -252,7 +250,6 @@ Module Bessel
 
         'where g(n) is the gamma function
 
-        Dim x As Double 'x = variable being tested for Bessel I
         Dim I As Short 'control of series calculation loop
         Dim rsum, tk, rk, tx As Double
         I = 1
@@ -351,14 +348,14 @@ Module Bessel
             If Math.Abs(theValue2) > 1000.0# Then deci = 0
         End If
         If deci > 0 Then
-            theNumberFormat = StrDup(CInt(theWidth), "#") & "." & StrDup(deci - 1, "#") & "0"
+            theNumberFormat = StrDup(theWidth, "#") & "." & StrDup(deci - 1, "#") & "0"
         Else
-            theNumberFormat = StrDup(CInt(theWidth), "#")
+            theNumberFormat = StrDup(theWidth, "#")
         End If
         If theWidth > 1 Then
             ' The result is padded and cut to theWidth characters from the right, so wider output
             ' loses its leading characters.
-            theResult = Right(StrDup(CInt(theWidth), " ") & VB6.Format(Val(theValue), theNumberFormat), CInt(theWidth))
+            theResult = Right(StrDup(theWidth, " ") & VB6.Format(Val(theValue), theNumberFormat), theWidth)
         Else
             theResult = VB6.Format(Val(theValue), theNumberFormat)
         End If

@@ -17,8 +17,6 @@ Module Connection
         'Purpose:
         'To determine the legal sizes to return to the calling object
 
-        Dim strODHeader As String = " 00000.0000"
-        Dim strItemFormat As String = "#.0000"
         Dim intI As Integer
         Dim intIndicator As Integer
         Dim strItemOD As String
@@ -28,7 +26,6 @@ Module Connection
         Dim dTRUNIT() As Double
         Dim dblTsat As Double
         Dim dblTin As Double
-        Dim dblDT As Double
         Dim dblSize As Double
         Dim dblDeltaP As Double
         Dim dblFPM As Double
@@ -50,7 +47,7 @@ Module Connection
                 dblTsat = NistRefrigerants.NISTVaporSatTemperature(dblP)
             Else
                 ' process the Condensing Liquid side, inlet
-                dblTsat = NistRefrigerants.NISTLiquidSatTemperature(CSng(dblP))
+                dblTsat = NistRefrigerants.NISTLiquidSatTemperature(dblP)
             End If
             intI = 0
             intIndicator = 0
@@ -85,7 +82,7 @@ Module Connection
                         dblTin = NistRefrigerants.NISTVaporSatTemperature(dblP - dblDeltaP)
                     Else
                         ' process the Condensing Liquid side, outlet
-                        dblTin = NistRefrigerants.NISTLiquidSatTemperature(CSng(dblP - dblDeltaP))
+                        dblTin = NistRefrigerants.NISTLiquidSatTemperature(dblP - dblDeltaP)
                     End If
 
                     ' Saturation temperature drop across the connection

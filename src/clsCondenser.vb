@@ -1,6 +1,5 @@
 Option Strict Off
 Option Explicit On
-Imports System.math
 Imports VB6 = Microsoft.VisualBasic.Compatibility.VB6
 
 ''' <summary>
