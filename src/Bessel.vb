@@ -53,9 +53,9 @@ Module Bessel
 
 
             ' Fewer than 30 terms means the tail fell below tol relative to the sum, so the result
-            ' is scaled by e^x/sqrt(6.28318*x); otherwise the power series is used instead.
+            ' is scaled by e^x/sqrt(2*PI*x); otherwise the power series is used instead.
             If (i <= 30) Then
-                ra *= (Math.Exp(var_x) / (Math.Sqrt(6.28318 * var_x)))
+                ra *= (Math.Exp(var_x) / (Math.Sqrt(2 * PI * var_x)))
             Else
                 ra = calc_series(var_x, var_n, tol)
             End If

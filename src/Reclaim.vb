@@ -58,7 +58,7 @@ Module Reclaim
         DelPrsc = -1.0#
         Trq10 = -1.0#
         RTLDS = -1.0#
-        On Error GoTo L2
+        On Error GoTo ErrorHandler
 
         Dim Effect As Double
         Dim SurfEff As Double
@@ -320,7 +320,7 @@ Module Reclaim
         RTLDS = TrOut
         Exit Function
 
-L2:
+ErrorHandler:
         Debug.Print(VB6.TabLayout("Error in DeSuperReheat()", Err.Number & Err.Description))
         ' Error codes are 20000 plus Err.Number. Outputs assigned before the fault keep their
         ' values.
