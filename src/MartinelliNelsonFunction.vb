@@ -296,10 +296,10 @@ Module MartinelliNelsonFunction
         '
         '   Setup interpolation
         '
-        nx = CShort(UBound(X))
+        nx = UBound(X)
         ' The upper bound of each array, not its count of filled entries, sets the far edge used
         ' in the range tests.
-        ny = CShort(UBound(y))
+        ny = UBound(y)
 
         ' Relative position of the point in the X range
         dpartx = (xpt - X(1)) / (X(nx) - X(1))
