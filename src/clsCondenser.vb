@@ -58,8 +58,8 @@ Public Class clsCondenser
     Private mcolOutConnLL As Collection
     Private mcolOutConnDL As Collection
     ''' <summary>
-    ''' Connection data per output slot. ClearOutCollections fills slots 0 to MAXCOILS, and the run code
-    ''' writes slots 1 and 2.
+    ''' Connection data per output slot. ClearOutCollections fills slots 0 to MAXCOILS, and the run
+    ''' code writes slots 1 and 2.
     ''' </summary>
     Private mcolOutConnHGList(MAXCOILS) As Collection
     Private mcolOutConnLLList(MAXCOILS) As Collection
@@ -1227,7 +1227,8 @@ Public Class clsCondenser
 
             ' Only "R", "S", "D" and "H" compute anything. Any other choice, including "O" and the
             ' "C" set at construction, leaves retVal 0, so Execute returns 0 with no saved output.
-            ' "D" and "H" set none of these, so nothing from an earlier run is saved with them.
+            ' "D" and "H" set none of these, and a failed "R" leaves them so, so nothing from an
+            ' earlier run is saved or kept with them.
             mdblQcds = 0
             mdblPrq10 = 0
             mdblPrq20 = 0
@@ -1299,11 +1300,6 @@ Public Class clsCondenser
                         mdblTrq10 = 0
                         mdblWr = 0
                         mdblRTLDS = 0
-                        mdblPrq10 = 0
-                        mdblPrq20 = 0
-                        mdblDelPrCoil = 0
-                        mstrLLConnSize = ""
-                        mstrDLConnSize = ""
                         mstrHGConnSize = ""
                     End If
                 Case "S" 'Size thru Rating a selected coil...
