@@ -218,7 +218,6 @@ Module Reclaim
                     Rxi = AreaRatio * Dot / (24.0# * Kt) * Math.Log(Dot / dit)
                     WrCirc = Wr / Ncirc
                     Gref = 144.0# * WrCirc / (PI / 4 * dit ^ 2)
-                    PS = NISTVaporSatPressure(Tcond)
                     Trvavg = (Trv40 + Tcond) / 2.0#
                     Trv3xi = 1.0#
                     iConv = 1
